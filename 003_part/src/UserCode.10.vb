@@ -101,7 +101,7 @@ Partial Public Module UserCode
             e.Form.Controls("取消").Enabled = False
             e.Form.Controls("Panel1").Enabled = True
         Else
-            Picturebox13.Image = GlobalProperties.GetImage("31 (17).png")
+            Picturebox13.Image = GlobalProperties.GetImage("Images\31 (17).png")
             e.Form.Controls("提示").Text = ""
             e.Form.Controls("成功").Text = "请在左边输入两次新密码,最多8位数字且两次输入必须一致!"
             e.Form.Controls("GroupBox4").Enabled = True

@@ -26,7 +26,7 @@ Public Module UserCode
             e.Form.Controls("取消").Enabled = False
             e.Form.Controls("Panel1").Enabled = True
         Else
-            x.Image = GetImage("31 (17).png")
+            x.Image = GetImage("Images\31 (17).png")
             e.Form.Controls("提示").Text = ""
             e.Form.Controls("成功").Text = "请在左边输入新用户名称,仅限输入中文且最多5个汉字!"
             e.Form.Controls("GroupBox4").Enabled = True

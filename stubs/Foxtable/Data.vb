@@ -99,7 +99,9 @@ Namespace Foxtable
                 If r.RowState = System.Data.DataRowState.Deleted Then
                     s.Delete()
                 Else
-                    s.ItemArray = r.ItemArray
+                    For Each c As System.Data.DataColumn In Store.Columns
+                        If c.Expression = "" Then s(c.ColumnName) = r(c.ColumnName)
+                    Next
                 End If
             Next
             Loaded.AcceptChanges()

@@ -46,7 +46,7 @@ Namespace Foxtable
             For Each t In doc.Root.Elements("Table")
                 Dim schema As New System.Data.DataTable(t.@name)
                 For Each c In t.Elements("Column")
-                    schema.Columns.Add(c.@name, System.Type.GetType("System." & c.@type))
+                    schema.Columns.Add(c.@name, System.Type.GetType("System." & c.@type), If(c.@expression, ""))
                 Next
                 For Each r In t.Elements("Row")
                     Dim row = schema.NewRow()

@@ -398,10 +398,15 @@ Namespace Foxtable.WinForm
         Inherits Control
 
         Friend Sub New(x As XElement, form As Form)
-            MyBase.New(x, form, If(x.Name.LocalName = "GroupBox", New System.Windows.Forms.GroupBox With {.Text = x.@name, .AutoSize = True, .MinimumSize = New Size(900, 40)}, CType(New FlowLayoutPanel With {.AutoSize = True, .MinimumSize = New Size(900, 30), .BorderStyle = BorderStyle.FixedSingle}, System.Windows.Forms.Control)))
+            MyBase.New(x, form, If(x.Name.LocalName = "GroupBox", New System.Windows.Forms.GroupBox With {.AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}, New System.Windows.Forms.Panel))
+            Dim inner As New FlowLayoutPanel With {.AutoSize = True, .MinimumSize = New Size(940, 30), .MaximumSize = New Size(940, 0), .Location = New Point(3, 16)}
             If TypeOf BaseControl Is System.Windows.Forms.GroupBox Then
-                Dim inner As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoSize = True}
                 BaseControl.Controls.Add(inner)
+                BaseControl = inner
+            Else
+                inner.BorderStyle = BorderStyle.FixedSingle
+                Holder.Controls.Remove(BaseControl)
+                Holder.Controls.Add(inner)
                 BaseControl = inner
             End If
         End Sub
