@@ -73,6 +73,24 @@ Public Module Ui
         C(form, control).PerformClick()
     End Sub
 
+    ' Types into a control as a user would: focus it, set the text, then leave it (Enter,
+    ' TextChanged, Leave and Validating run).
+    Public Sub Type(form As String, control As String, text As String)
+        Dim box = C(form, control)
+        Forms(form).BaseForm.Activate()
+        Forms(form).BaseForm.ActiveControl = box.BaseControl
+        box.Text = text
+        Forms(form).BaseForm.SelectNextControl(box.BaseControl, True, True, True, True)
+    End Sub
+
+    ' A product in 入库记录 and 库存统计: code, category, price, promotion price, available count.
+    Public Sub AddProduct(code As String, Optional available As Integer = 10, Optional promoted As Boolean = False, Optional frozen As Boolean = False)
+        AddRow("入库记录", "产品编号", code, "产品名称", "毛巾" & code, "产品类别", "日用品", "销售单价", 20, "促销单价", 15, "入库单价", 20, "促销", promoted, "入库数量", available, "总金额", 20 * available,
+               "RP使用", "否", "来源", "本地", "净重", 10, "入库日期", Date.Today, "到期日期", Date.Today.AddYears(1), "冻结下架", frozen, "经手人", "admin")
+        AddRow("库存统计", "产品编号", code, "产品名称", "毛巾" & code, "产品类别", "日用品", "销售单价", 20, "促销单价", 15, "促销", promoted, "入库日期", Date.Today, "入库数量", available,
+               "销售数量", 0, "剩余数量", available, "可用数量", available, "借出数量", 0, "归还数量", 0, "未还数量", 0, "产品押金", 0, "有效期至", Date.Today.AddYears(1), "冻结下架", frozen)
+    End Sub
+
     ' The rows stored in a table's file.
     Public Function Stored(table As String) As System.Data.DataTable
         Dim t As New System.Data.DataTable()

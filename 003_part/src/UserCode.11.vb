@@ -228,7 +228,7 @@ Partial Public Module UserCode
         Dim str As String = GlobalProperties.Forms("主界面").Controls("姓名").Text
         ' Trim removes any of the listed characters from both ends rather than a fixed prefix.
         ' This leaves the account name that AfterLoad placed between the brackets.
-        str = str.Trim("登录账号[]: ")
+        str = str.Trim("登录账号[]: ".ToCharArray())
         Dim safeStr As String = str.Replace("'", "''")
         ' Single quotes are doubled so the name stays one string literal inside the filter.
         GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & safeStr & "'"

@@ -144,7 +144,7 @@ Partial Public Module UserCode  '不要改变这一行
             dr("促销单价") = promoPrice
             ' Cash received minus the amount due. For example, 100 received against 95.5 due
             ' stores 4.5. A negative value means less cash was received than was due.
-            dr("收入差异") = CDbl(Format(cashReceived, "0.0")) - CDbl(Format(totalAmount, "0.0"))
+            dr("收入差异") = CDbl(Format(Val(cashReceived), "0.0")) - CDbl(Format(Val(totalAmount), "0.0"))
             If GlobalProperties.Tables("入库记录").Current("促销") = True Then
                 dr("促销") = True
             Else

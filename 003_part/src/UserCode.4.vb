@@ -7,7 +7,7 @@ Partial Public Module UserCode
     Public Sub Click_2defc72e(ByVal e As Foxtable.ControlEventArgs)
         Dim account As String
         account = Foxtable.GlobalProperties.Forms.Item("主界面").Controls("姓名").Text
-        account = account.Trim("登录账号[]: ")
+        account = account.Trim("登录账号[]: ".ToCharArray())
         GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & account.Replace("'", "''") & "'"
         GlobalProperties.DataTables("账户管理").Load(True)
         Dim r As Foxtable.DataRow

@@ -182,7 +182,7 @@ Partial Public Module UserCode
         Dim UsersCombinedName As String = e.Form.Controls("姓名").Text
         ' Trim removes any of these characters from both ends, not the prefix as one piece, so an
         ' account name that starts or ends with one of them loses it too.
-        UsersCombinedName = UsersCombinedName.Trim("登录账号[]: ")
+        UsersCombinedName = UsersCombinedName.Trim("登录账号[]: ".ToCharArray())
         Dim dr0 As Foxtable.DataRow
         Dim dr As Foxtable.DataRow
         GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & Replace(UsersCombinedName, "'", "''") & "'"

@@ -28,7 +28,7 @@ Partial Public Module UserCode
         Dim price As String = e.Form.Controls("小计提示").Text
         ' String.Trim takes the literal as a set of characters and strips any of them from both
         ' ends, not the phrase itself, e.g. "应退还金额: 12.5 元" becomes "12.5".
-        price = price.Trim("应退还金额: 元")  '去除空格 文本
+        price = price.Trim("应退还金额: 元".ToCharArray())  '去除空格 文本
 
         Dim _num As Integer = e.Form.Controls("归还数量").Value
         '开始 更新 数据
