@@ -91,6 +91,24 @@ Public Module Ui
                "销售数量", 0, "剩余数量", available, "可用数量", available, "借出数量", 0, "归还数量", 0, "未还数量", 0, "产品押金", 0, "有效期至", Date.Today.AddYears(1), "冻结下架", frozen)
     End Sub
 
+    ' Presses a key in a control; True when the form's handler let it through.
+    Public Function Key(form As String, control As String, ch As Char) As Boolean
+        Dim args As New KeyPressEventArgs(ch)
+        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(C(form, control).BaseControl, {args})
+        Return Not args.Handled
+    End Function
+
+    ' Selects a tree node by its path ("a\b").
+    Public Sub SelectNode(form As String, control As String, path As String)
+        Dim nodes = DirectCast(C(form, control).BaseControl, TreeView).Nodes
+        Dim node As TreeNode = Nothing
+        For Each part In path.Split("\"c)
+            node = nodes(part)
+            nodes = node.Nodes
+        Next
+        DirectCast(C(form, control).BaseControl, TreeView).SelectedNode = node
+    End Sub
+
     ' The rows stored in a table's file.
     Public Function Stored(table As String) As System.Data.DataTable
         Dim t As New System.Data.DataTable()

@@ -5,8 +5,8 @@ Imports Foxtable.Cells
 Partial Public Module UserCode
 	''' <summary>
 	''' Checks the required fields in order, and the first empty one is reported. If PictureBox17 is
-	''' visible, the whole stock-in record and stock summary are updated. Otherwise only the
-	''' promotion flag and promotion price change.
+	''' hidden (修改), the whole stock-in record and stock summary are updated. Otherwise (促销 shows
+	''' it) only the promotion flag and promotion price change.
 	''' </summary>
 	Public Sub Click_d0df5c96(ByVal e As Foxtable.ControlEventArgs)
 	 Dim 编号 As String=e.Form.Controls("TextBox1").Value
@@ -52,7 +52,7 @@ Partial Public Module UserCode
      Elseif (周期 >= 时间范围.Value) Then
     	e.Form.Controls("PictureBox16").Image =Foxtable.GlobalProperties.GetImage("Images\32 (48).png")
      	e.Form.Controls("信息提示").Text="有效日期必须大于当天日期!!"
-		Elseif e.Form.Controls("PictureBox17").Visible = True Then
+		Elseif e.Form.Controls("PictureBox17").Visible = False Then
       Dim Dr As DataRow 
          Dr = DataTables("入库记录").Find("[产品编号] = '"& Replace(编号, "'", "''") &"' ", "", 0) 
          Dr("入库日期")=Date.Today

@@ -98,6 +98,9 @@ Namespace Foxtable.WinForm
                 Holder.Controls.Add(New System.Windows.Forms.Label With {.Text = Name, .AutoSize = True, .ForeColor = Color.Gray})
                 Holder.Controls.Add(base)
             End If
+            If definition.@enabled = "False" Then base.Enabled = False
+            If definition.@visible = "False" Then Visible = False
+            If definition.@checked = "True" Then CObj(base).Checked = True
             Connect("Click", Sub(h) AddHandler base.Click, h)
             Connect("TextChanged", Sub(h) AddHandler base.TextChanged, h)
             Connect("Enter", Sub(h) AddHandler base.Enter, h)
