@@ -50,7 +50,7 @@ Namespace Foxtable
 
         Public Sub Load(Optional async As Boolean = False)
             Loaded.Clear()
-            For Each r In Store.Select(LoadFilter)
+            For Each r In Store.Select(LoadFilter, Order(Store))
                 Loaded.ImportRow(r)
             Next
             Loaded.AcceptChanges()
@@ -58,8 +58,13 @@ Namespace Foxtable
         End Sub
 
         Public Function Find(filter As String, Optional sort As String = "", Optional index As Integer = 0) As DataRow
-            Dim found = Loaded.Select(filter, sort)
+            Dim found = Loaded.Select(filter, If(sort = "", Order(Loaded), sort))
             Return If(index < found.Length, New DataRow(found(index), Me), Nothing)
+        End Function
+
+        ' Rows keep the order they were added in (by id), whatever the filter.
+        Friend Shared Function Order(t As System.Data.DataTable) As String
+            Return If(t.Columns.Contains("id"), "[id]", "")
         End Function
 
         Public Function AddNew(Optional count As Integer = 1) As DataRow

@@ -94,7 +94,7 @@ Namespace Foxtable
         End Property
 
         Friend Function DataRows() As List(Of System.Data.DataRow)
-            Dim rows = DataTable.Loaded.Select(_Filter).ToList()
+            Dim rows = DataTable.Loaded.Select(_Filter, DataTable.Order(DataTable.Loaded)).ToList()
             For Each g In SubtotalGroups
                 If Subtotaled AndAlso g.GroupOn <> "*" Then
                     rows = rows.OrderBy(Function(r) r(g.GroupOn).ToString()).ToList()
@@ -172,9 +172,11 @@ Namespace Foxtable
         End Function
 
         Public Sub ShowCell(row As Integer, column As Integer)
+            Host.Filling = True
             For Each g In Grids
                 If row >= 0 AndAlso row < g.Rows.Count Then g.FirstDisplayedScrollingRowIndex = row
             Next
+            Host.Filling = False
         End Sub
 
         ' "col|width|col|width": only these columns are shown, with these widths.
