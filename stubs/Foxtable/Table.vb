@@ -144,7 +144,7 @@ Namespace Foxtable
 
         Private Function TotalRow(g As SubtotalGroup, rows As List(Of System.Data.DataRow), value As Object) As Object()
             Dim cells(DataTable.Loaded.Columns.Count - 1) As Object
-            Dim captionAt = If(g.GroupOn = "*", 0, DataTable.Loaded.Columns.IndexOf(g.GroupOn))
+            Dim captionAt = DataTable.Loaded.Columns.IndexOf(If(g.GroupOn = "*", ShownColumns()(0).Key, g.GroupOn))
             cells(captionAt) = String.Format(g.Caption, value)
             For Each c In g.TotalOn.Split(","c)
                 Dim values = rows.Select(Function(r) r(c.Trim())).Where(Function(v) Not IsDBNull(v))
