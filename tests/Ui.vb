@@ -45,13 +45,18 @@ Public Module Ui
                     Messages.Clear()
                     Answers.Clear()
                     Data = Path.Combine(Path.GetTempPath(), "enterprise-" & Guid.NewGuid().ToString("N"))
-                    Host.Start(Path.Combine(Root, "project", "Enterprise.xml"), Data)
+                    Restart()
                     body()
                 Catch ex As Exception
                     failure = ex
                 End Try
             End Sub, MethodInvoker))
         If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    ' Starts the program again on the same data folder.
+    Public Sub Restart()
+        Host.Start(Path.Combine(Root, "project", "Enterprise.xml"), Data)
     End Sub
 
     Public ReadOnly Property Root As String

@@ -98,9 +98,6 @@ Namespace Foxtable.WinForm
                 Holder.Controls.Add(New System.Windows.Forms.Label With {.Text = Name, .AutoSize = True, .ForeColor = Color.Gray})
                 Holder.Controls.Add(base)
             End If
-            If definition.@enabled = "False" Then base.Enabled = False
-            If definition.@visible = "False" Then Visible = False
-            If definition.@checked = "True" Then CObj(base).Checked = True
             Connect("Click", Sub(h) AddHandler base.Click, h)
             Connect("TextChanged", Sub(h) AddHandler base.TextChanged, h)
             Connect("Enter", Sub(h) AddHandler base.Enter, h)
@@ -129,19 +126,25 @@ Namespace Foxtable.WinForm
         End Sub
 
         Friend Shared Function Create(x As XElement, form As Form) As Control
+            Dim c As Control
             Select Case x.Name.LocalName
-                Case "TextBox" : Return New TextBox(x, form)
-                Case "Label" : Return New Label(x, form)
-                Case "Button" : Return New Button(x, form)
-                Case "PictureBox" : Return New PictureBox(x, form)
-                Case "CheckBox" : Return New CheckBox(x, form)
-                Case "RadioButton" : Return New RadioButton(x, form)
-                Case "ComboBox" : Return New ComboBox(x, form)
-                Case "DateTimePicker" : Return New DateTimePicker(x, form)
-                Case "TreeView" : Return New TreeView(x, form)
-                Case "Table" : Return New Table(x, form)
-                Case Else : Return New Panel(x, form)
+                Case "TextBox" : c = New TextBox(x, form)
+                Case "Label" : c = New Label(x, form)
+                Case "Button" : c = New Button(x, form)
+                Case "PictureBox" : c = New PictureBox(x, form)
+                Case "CheckBox" : c = New CheckBox(x, form)
+                Case "RadioButton" : c = New RadioButton(x, form)
+                Case "ComboBox" : c = New ComboBox(x, form)
+                Case "DateTimePicker" : c = New DateTimePicker(x, form)
+                Case "TreeView" : c = New TreeView(x, form)
+                Case "Table" : c = New Table(x, form)
+                Case Else : c = New Panel(x, form)
             End Select
+            ' The form's first state: enabled="False", visible="False", checked="True".
+            If x.@enabled = "False" Then c.Enabled = False
+            If x.@visible = "False" Then c.Visible = False
+            If x.@checked = "True" Then CObj(c).Checked = True
+            Return c
         End Function
 
         Public Overridable Property Text As String
