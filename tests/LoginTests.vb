@@ -4,6 +4,8 @@ Public Class LoginTests
     Public Sub StartShowsLoginAndLoginOpensMain()
         Ui.Run(
             Sub()
+                AddProduct("A001")
+                Restart()
                 Assert.True(Forms("登录").Opened)
                 Login()
                 Assert.Empty(Messages)

@@ -58,11 +58,13 @@ Namespace Foxtable
                 Dim table As New DataTable(t.@name, schema, If(t.Elements("Column").Any(), Path.Combine(dataFolder, t.@name & ".xml"), Nothing))
                 DataTableList.Items(t.@name) = table
                 table.Grid.CurrentChangedHandler = t.@CurrentChanged
-                table.Load()
             Next
             FormList = New FormCollection
             For Each f In doc.Root.Elements("Form")
                 FormList.Items(f.@name) = New WinForm.Form(f)
+            Next
+            For Each t In DataTableList.Items.Values
+                t.Load()
             Next
             FormList(doc.Root.@start).Open()
         End Sub

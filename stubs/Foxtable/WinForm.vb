@@ -89,7 +89,7 @@ Namespace Foxtable.WinForm
             Me.Form = form
             Name = definition.@name
             BaseControl = base
-            base.Text = If(definition.@text, If(TypeOf base Is System.Windows.Forms.ButtonBase, Name, ""))
+            base.Text = If(definition.@text, If(TypeOf base Is System.Windows.Forms.ButtonBase OrElse TypeOf base Is System.Windows.Forms.GroupBox, Name, ""))
             If definition.@width IsNot Nothing Then base.Width = CInt(definition.@width)
             If TypeOf base Is System.Windows.Forms.ButtonBase OrElse TypeOf base Is System.Windows.Forms.GroupBox Then
                 Holder = base
