@@ -245,38 +245,39 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class CheckBox
+    ' A check box or radio button.
+    Public MustInherit Class CheckControl
         Inherits Control
 
-        Friend Sub New(x As XElement, form As Form)
-            MyBase.New(x, form, New System.Windows.Forms.CheckBox With {.AutoSize = True})
+        Protected Sub New(x As XElement, form As Form, base As System.Windows.Forms.ButtonBase)
+            MyBase.New(x, form, base)
+            base.AutoSize = True
         End Sub
 
         Public Property Checked As Boolean
             Get
-                Return DirectCast(BaseControl, System.Windows.Forms.CheckBox).Checked
+                Return CObj(BaseControl).Checked
             End Get
             Set(value As Boolean)
-                DirectCast(BaseControl, System.Windows.Forms.CheckBox).Checked = value
+                CObj(BaseControl).Checked = value
             End Set
         End Property
     End Class
 
-    Public Class RadioButton
-        Inherits Control
+    Public Class CheckBox
+        Inherits CheckControl
 
         Friend Sub New(x As XElement, form As Form)
-            MyBase.New(x, form, New System.Windows.Forms.RadioButton With {.AutoSize = True})
+            MyBase.New(x, form, New System.Windows.Forms.CheckBox)
         End Sub
+    End Class
 
-        Public Property Checked As Boolean
-            Get
-                Return DirectCast(BaseControl, System.Windows.Forms.RadioButton).Checked
-            End Get
-            Set(value As Boolean)
-                DirectCast(BaseControl, System.Windows.Forms.RadioButton).Checked = value
-            End Set
-        End Property
+    Public Class RadioButton
+        Inherits CheckControl
+
+        Friend Sub New(x As XElement, form As Form)
+            MyBase.New(x, form, New System.Windows.Forms.RadioButton)
+        End Sub
     End Class
 
     Public Class ComboBox
