@@ -16,9 +16,6 @@ Namespace Foxtable
     Public Enum AggregateEnum
         Sum
         Count
-        Average
-        Max
-        Min
         Compose
     End Enum
 

@@ -184,10 +184,6 @@ Namespace Foxtable.WinForm
                 Holder.Visible = value
             End Set
         End Property
-
-        Public Sub Focus()
-            BaseControl.Focus()
-        End Sub
     End Class
 
     Public Class TextBox
@@ -372,14 +368,11 @@ Namespace Foxtable.WinForm
             Next
         End Sub
 
-        Public Property SelectedNode As TreeNode
+        Public ReadOnly Property SelectedNode As TreeNode
             Get
                 Dim n = DirectCast(BaseControl, System.Windows.Forms.TreeView).SelectedNode
                 Return If(n Is Nothing, Nothing, New TreeNode(n))
             End Get
-            Set(value As TreeNode)
-                DirectCast(BaseControl, System.Windows.Forms.TreeView).SelectedNode = value?.Node
-            End Set
         End Property
     End Class
 
