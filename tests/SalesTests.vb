@@ -216,6 +216,8 @@ Public Class SalesTests
                 Click("销售明细", "生成报表")
                 Assert.Equal({"暂未查询到任何销售记录数据,不能生成报表!"}, Messages)
                 C("销售明细", "ComboBox1").Text = "全部"
+                Assert.False(C("销售明细", "DateTimePicker1").Enabled)
+                Assert.False(C("销售明细", "产品编号").Enabled)
                 Click("销售明细", "查询")
                 File.Delete(Path.Combine("excel", "库存统计.xls"))
                 Click("销售明细", "生成报表")
