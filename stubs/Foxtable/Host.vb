@@ -28,11 +28,7 @@ Namespace Foxtable
         ' Opens the project file on the data folder (default: "data" beside the project file)
         ' and shows its start form.
         Public Sub Start(projectFile As String, Optional dataFolder As String = Nothing)
-            Exiting = True
-            For Each f In FormList.Items.Values
-                f.BaseForm.Close()
-            Next
-            Exiting = False
+            CloseAll()
             Ended = False
             Dim doc = XDocument.Load(projectFile)
             Folder = Path.GetDirectoryName(Path.GetFullPath(projectFile))
@@ -91,6 +87,15 @@ Namespace Foxtable
                     If Not FormList.Items.Values.Any(Function(f) f.Opened) Then Finish()
                 End Sub
             t.Start()
+        End Sub
+
+        ' Closes every form of the project without raising BeforeClose.
+        Friend Sub CloseAll()
+            Exiting = True
+            For Each f In FormList.Items.Values
+                f.BaseForm.Close()
+            Next
+            Exiting = False
         End Sub
 
         Friend Sub Finish()
@@ -204,11 +209,7 @@ Namespace Foxtable
         ' Closes the forms and ends the program; with save, the changed tables are stored first.
         Public Sub [Exit](Optional save As Boolean = False)
             If save Then DataTableList.Save()
-            Exiting = True
-            For Each f In FormList.Items.Values
-                f.BaseForm.Close()
-            Next
-            Exiting = False
+            CloseAll()
             Finish()
         End Sub
     End Class

@@ -207,14 +207,15 @@ Namespace Foxtable
         Private Sub Show()
             Dim now = If(_Position >= 0 AndAlso _Position < Shown.Count, Shown(_Position), Nothing)
             If Redraw Then
+                Dim cols = ShownColumns()
                 For Each g In Grids
                     Host.Filling = True
                     g.Columns.Clear()
-                    For Each c In ShownColumns()
+                    For Each c In cols
                         g.Columns(g.Columns.Add(c.Key, c.Key)).Width = c.Value
                     Next
                     For Each r In Shown
-                        g.Rows.Add(ShownColumns().Select(Function(c) Cell(r, c.Key)).ToArray())
+                        g.Rows.Add(cols.Select(Function(c) Cell(r, c.Key)).ToArray())
                     Next
                     If _Position >= 0 AndAlso _Position < g.Rows.Count Then g.CurrentCell = g.Rows(_Position).Cells(0)
                     Host.Filling = False

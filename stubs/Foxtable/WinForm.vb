@@ -67,7 +67,7 @@ Namespace Foxtable.WinForm
         End Sub
 
         Private Sub AddControls(parent As XElement, into As System.Windows.Forms.Control)
-            For Each x In parent.Elements().Where(Function(e) e.Name.LocalName <> "Column" AndAlso e.Name.LocalName <> "Row")
+            For Each x In parent.Elements()
                 Dim c = Control.Create(x, Me)
                 Map(c.Name) = c
                 into.Controls.Add(c.Holder)
@@ -89,9 +89,10 @@ Namespace Foxtable.WinForm
             Me.Form = form
             Name = definition.@name
             BaseControl = base
-            base.Text = If(definition.@text, If(TypeOf base Is System.Windows.Forms.ButtonBase OrElse TypeOf base Is System.Windows.Forms.GroupBox, Name, ""))
-            If definition.@width IsNot Nothing Then base.Width = CInt(definition.@width)
-            If TypeOf base Is System.Windows.Forms.ButtonBase OrElse TypeOf base Is System.Windows.Forms.GroupBox Then
+            ' A button, check box or group box shows its name as its own text; others get a label.
+            Dim captioned = TypeOf base Is System.Windows.Forms.ButtonBase OrElse TypeOf base Is System.Windows.Forms.GroupBox
+            base.Text = If(definition.@text, If(captioned, Name, ""))
+            If captioned Then
                 Holder = base
             Else
                 Holder = New FlowLayoutPanel With {.AutoSize = True, .WrapContents = False}
@@ -147,7 +148,7 @@ Namespace Foxtable.WinForm
             Return c
         End Function
 
-        Public Overridable Property Text As String
+        Public Property Text As String
             Get
                 Return BaseControl.Text
             End Get
@@ -381,7 +382,7 @@ Namespace Foxtable.WinForm
         Inherits Control
 
         Friend Sub New(x As XElement, form As Form)
-            MyBase.New(x, form, New DataGridView With {.Width = CInt(If(x.@width, "900")), .Height = 260, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .RowHeadersWidth = 24})
+            MyBase.New(x, form, New DataGridView With {.Width = 900, .Height = 260, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .RowHeadersWidth = 24})
             Dim grid = DirectCast(BaseControl, DataGridView)
             Dim model = GlobalProperties.Tables(x.@table)
             model.Grids.Add(grid)
