@@ -31,6 +31,22 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TwoRetailSalesInARowAreBothStored()
+        Ui.Run(
+            Sub()
+                AddProduct("A001")
+                Login()
+                For Each quantity In {"3", "2"}
+                    Sell("A001", quantity)
+                    C("主界面", "收到现金").Text = "50"
+                    Click("主界面", "确定")
+                Next
+                Assert.Equal({"20", "20"}, Stored("销售数据").Rows.Cast(Of Data.DataRow).Select(Function(r) r("折后单价").ToString()))
+                Assert.Equal(5, Stored("库存统计").Rows(0)("销售数量"))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ProductCodeChecks()
         Ui.Run(
             Sub()

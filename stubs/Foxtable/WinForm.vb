@@ -281,9 +281,34 @@ Namespace Foxtable.WinForm
         Inherits Control
 
         Friend Sub New(x As XElement, form As Form)
-            MyBase.New(x, form, New System.Windows.Forms.ComboBox With {.Width = 150})
+            MyBase.New(x, form, New Box With {.Width = 150})
             If x.@list IsNot Nothing Then ComboList = x.@list
         End Sub
+
+        ' The selection follows the text (the item's index, or none), and every change of the
+        ' text raises TextChanged once.
+        Private Class Box
+            Inherits System.Windows.Forms.ComboBox
+            Private Quiet As Boolean
+
+            Public Overrides Property Text As String
+                Get
+                    Return MyBase.Text
+                End Get
+                Set(value As String)
+                    Dim old = MyBase.Text
+                    Quiet = True
+                    SelectedIndex = Items.IndexOf(value)
+                    MyBase.Text = value
+                    Quiet = False
+                    If MyBase.Text <> old Then OnTextChanged(EventArgs.Empty)
+                End Set
+            End Property
+
+            Protected Overrides Sub OnTextChanged(e As EventArgs)
+                If Not Quiet Then MyBase.OnTextChanged(e)
+            End Sub
+        End Class
 
         ' The choices, "a|b|c".
         Public Property ComboList As String
