@@ -94,7 +94,7 @@ Public Class AccountTests
     End Sub
 
     <Fact>
-    Public Sub ResetNameAndPasswordStoredOnExit()
+    Public Sub ResetNameAndPasswordAreStored()
         Ui.Run(
             Sub()
                 OpenSettings()
@@ -110,6 +110,7 @@ Public Class AccountTests
                 C("系统设置", "新用户名").Text = "收银员"
                 Click("系统设置", "提交")
                 Assert.Equal("输入新用户名修改成功!", Tip())
+                Assert.Equal("收银员", Stored("账户管理").Select("[用户账号] = 'clerk'")(0)("用户姓名"))
                 Click("系统设置", "修改密码")
                 Click("系统设置", "提交")
                 Assert.Equal("请输入新密码,最多8位数字,且不能为空!", Tip())
@@ -123,12 +124,23 @@ Public Class AccountTests
                 Click("系统设置", "修改密码")
                 Click("系统设置", "取消")
                 Assert.Equal({"未知", False, True}, {C("系统设置", "账号").Text, C("系统设置", "GroupBox4").Enabled, C("系统设置", "Panel1").Enabled})
-                Assert.Equal("店员", Stored("账户管理").Select("[用户账号] = 'clerk'")(0)("用户姓名"))
-                Syscmd.Project.Exit(True)
-                Assert.Equal("收银员", Stored("账户管理").Select("[用户账号] = 'clerk'")(0)("用户姓名"))
                 Restart()
                 Login("clerk", "2468")
                 Assert.True(Forms("主界面").Opened)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ExitAfterResettingAnotherPasswordLogsOut()
+        Ui.Run(
+            Sub()
+                OpenSettings()
+                SelectNode("系统设置", "TreeView1", "clerk")
+                Click("系统设置", "重置密码")
+                Answers.Enqueue(DialogResult.OK)
+                Click("主界面", "退出")
+                Assert.True(Host.Ended)
+                Assert.Equal(False, Stored("账户管理").Select("[用户账号] = 'admin'")(0)("用户状态"))
             End Sub)
     End Sub
 

@@ -190,9 +190,6 @@ Public Class LendingTests
                 Assert.Equal("撤销该还货记录成功!", Messages.Last())
                 Assert.Equal("撤销数量:2 ,金额:36 元", C("还货", "小计提示").Text)
                 Assert.False(C("还货", "确定").Enabled)
-                Assert.Equal(2, Stored("还货记录").Rows.Count)
-                Answers.Enqueue(DialogResult.OK)
-                Click("主界面", "退出")
                 Assert.Equal(1, Stored("还货记录").Rows.Count)
                 loan = Row("借货记录", "[业主姓名] = '张三'")
                 Assert.Equal({2, 1, 36.0, False}, {loan("未还数量"), loan("归还数量"), loan("小计"), loan("完成状态")})
@@ -200,6 +197,68 @@ Public Class LendingTests
                 Assert.Equal({1, 2, 18.0, False}, {owner("归还数量"), owner("未还数量"), owner("返还押金"), owner("完成状态")})
                 stock = Row("库存统计", "[产品编号] = 'A001'")
                 Assert.Equal({8, 8, 1, 2, 36.0}, {stock("剩余数量"), stock("可用数量"), stock("归还数量"), stock("未还数量"), stock("产品押金")})
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReturnAfterLendingAnotherProduct()
+        Ui.Run(
+            Sub()
+                AddProduct("A101")
+                AddProduct("B202")
+                Login()
+                Click("主界面", "Button5")
+                C("借货", "TextBox2").Text = "张三"
+                For Each code In {"A101", "B202"}
+                    C("借货", "TextBox1").Text = code
+                    Click("借货", "查询")
+                    C("借货", "数量").Text = "3"
+                    Click("借货", "Button2")
+                Next
+                Click("主界面", "Button6")
+                C("还货", "归还数量").Text = "1"
+                Click("还货", "确定")
+                Assert.Equal("还货成功!", C("还货", "小计提示").Text)
+                Assert.Equal({8, 7}, Stored("库存统计").Rows.Cast(Of Data.DataRow).Select(Function(r) r("可用数量")))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UndoAReturnAfterReturningAnotherProduct()
+        Ui.Run(
+            Sub()
+                AddLoans()
+                Login()
+                Click("主界面", "Button6")
+                For Each move In {"下一条", "上一条"}
+                    C("还货", "归还数量").Text = "1"
+                    Click("还货", "确定")
+                    Click("还货", move)
+                Next
+                Click("还货", "撤销还货")
+                Click("撤销还货", "撤销")
+                Assert.Equal("撤销该还货记录成功!", Messages.Last())
+                Assert.Equal(7, Row("库存统计", "[产品编号] = 'A001'")("可用数量"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConvertAfterOtherJobsNarrowedTheTables()
+        Ui.Run(
+            Sub()
+                AddLoans(due:=10)
+                Login()
+                Type("主界面", "产品编号", "B001")
+                Click("主界面", "Button6")
+                Click("还货", "下一条")
+                C("还货", "归还数量").Text = "1"
+                Click("还货", "确定")
+                Click("还货", "上一条")
+                Click("未还货", "转销售")
+                Assert.Equal("成功将该过期借货记录转换成当天销售!", Messages.Last())
+                Assert.Equal({"A001", 3}, {Row("销售数据", "").Item("产品编号"), Row("销售数据", "").Item("数量")})
+                Assert.Equal(3, Row("库存统计", "[产品编号] = 'A001'")("销售数量"))
+                Assert.Equal(3, Row("借货统计", "[业主姓名] = '张三'")("归还数量"))
             End Sub)
     End Sub
 
@@ -226,7 +285,8 @@ Public Class LendingTests
                 Assert.Equal({3, 4}, {Row("库存统计", "[产品编号] = 'A001'")("销售数量"), Row("库存统计", "[产品编号] = 'A001'")("可用数量")})
                 Dim owner = Row("借货统计", "[业主姓名] = '张三'")
                 Assert.Equal({3, 0, 54.0}, {owner("归还数量"), owner("未还数量"), owner("返还押金")})
-                Assert.Equal({0, 0.0}, {Row("借货记录", "[业主姓名] = '张三'")("未还数量"), Row("借货记录", "[业主姓名] = '张三'")("小计")})
+                Dim loan = Row("借货记录", "[业主姓名] = '张三'")
+                Assert.Equal({0, 3, 0.0}, {loan("未还数量"), loan("归还数量"), loan("小计")})
                 Click("未还货", "转销售")
                 Click("未还货", "延期")
                 Click("未还货", "生成报表")

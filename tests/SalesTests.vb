@@ -126,6 +126,25 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub UndoAnEarlierSaleAfterSellingAnotherProduct()
+        Ui.Run(
+            Sub()
+                AddProduct("A001")
+                AddProduct("B002")
+                Login()
+                Sell("A001", "3")
+                Click("主界面", "确定")
+                Sell("B002", "2")
+                Click("主界面", "确定")
+                Dim grid = DirectCast(C("主界面", "Table1").BaseControl, DataGridView)
+                grid.CurrentCell = grid.Rows(0).Cells(0)
+                Click("主界面", "撤销")
+                Assert.Equal("( 撤销/删除 )销售数据成功", C("主界面", "错误提示").Text)
+                Assert.Equal({10, 8}, Stored("库存统计").Rows.Cast(Of Data.DataRow).Select(Function(r) r("可用数量")))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SalesDetailFromTodaysSalesUndoesASale()
         Ui.Run(
             Sub()

@@ -254,6 +254,41 @@ Public Class StockTests
     End Sub
 
     <Fact>
+    Public Sub ProductQueriesShowTheRowAfterACategoryWasPicked()
+        Ui.Run(
+            Sub()
+                AddRow("产品类别", "类别名称", "饮料", "折扣", 0.8)
+                AddProduct("A001")
+                Login()
+                Click("主界面", "Button10")
+                Dim pickDrinks = Sub()
+                                     SelectNode("商品管理", "TreeView1", "日用品")
+                                     SelectNode("商品管理", "TreeView1", "饮料")
+                                 End Sub
+                pickDrinks()
+                Click("主界面", "Button2")
+                C("库存查询", "编号").Text = "A001"
+                Click("库存查询", "查询")
+                Assert.Equal(1, Tables("库存统计").Rows.Count)
+                pickDrinks()
+                C("库存查询", "ComboBox1").Text = "产品名称"
+                C("库存查询", "编号").Text = "毛巾A001"
+                Click("库存查询", "查询")
+                Assert.Equal(1, Tables("库存统计").Rows.Count)
+                pickDrinks()
+                Click("主界面", "Button4")
+                Query("A001")
+                Assert.Equal(1, Tables("库存统计").Rows.Count)
+                pickDrinks()
+                Click("主界面", "Button5")
+                C("借货", "TextBox2").Text = "张三"
+                C("借货", "TextBox1").Text = "A001"
+                Click("借货", "查询")
+                Assert.Equal(1, Tables("库存统计").Rows.Count)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub StockQueryByCodeAndName()
         Ui.Run(
             Sub()

@@ -32,6 +32,7 @@ Partial Public Module UserCode
             '首先载入数据表
             GlobalProperties.DataTables("库存统计").LoadFilter = " [产品编号] = '" & Replace(eMeno, "'", "''") & "'"
             GlobalProperties.DataTables("库存统计").Load(True)
+            GlobalProperties.Tables("库存统计").Filter = ""
             Dim dr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & Replace(eMeno, "'", "''") & "' ", "", 0)
             ' No matching row leaves the product fields showing their earlier values.
             If dr Is Nothing Then
@@ -46,6 +47,7 @@ Partial Public Module UserCode
             '首先载入数据表
             GlobalProperties.DataTables("库存统计").LoadFilter = " [产品名称] = '" & Replace(eMeno, "'", "''") & "'"
             GlobalProperties.DataTables("库存统计").Load(True)
+            GlobalProperties.Tables("库存统计").Filter = ""
             Dim ddr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品名称] = '" & Replace(eMeno, "'", "''") & "' ", "", 0)
             If ddr Is Nothing Then
                 MessageBox.Show("系统中没有对应的产品名称,请检查是否输错!", "温馨提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -191,6 +191,7 @@ Partial Public Module UserCode
             ' If neither field and match type pair matches, the LoadFilter from the previous query
             ' is loaded again.
             GlobalProperties.DataTables("库存统计").Load(True)
+            GlobalProperties.Tables("库存统计").Filter = ""
 
         End If
     End Sub

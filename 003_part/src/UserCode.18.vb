@@ -186,6 +186,8 @@ Partial Public Module UserCode
                 MessageBox.Show("该商品已经转换成当天销售,无需再转换!", "温馨提示")
                 Return
             End If
+            GlobalProperties.DataTables("入库记录").LoadFilter = "[产品编号] = '" & GlobalProperties.Tables("借货记录").Current.Item("产品编号") & "'"
+            GlobalProperties.DataTables("入库记录").Load(True)
             Dim foundrows As Foxtable.DataRow = GlobalProperties.DataTables("入库记录").Find("[产品编号] = '" & GlobalProperties.Tables("借货记录").Current.Item("产品编号") & "' ", "", 0)
             Dim newrow As Foxtable.DataRow = GlobalProperties.DataTables("销售数据").AddNew(1)
             newrow.Item("产品编号") = foundrows.Item("产品编号")
@@ -206,11 +208,15 @@ Partial Public Module UserCode
             newrow.Item("促销单价") = 0
             newrow.Item("收入差异") = 0
 
+            GlobalProperties.DataTables("库存统计").LoadFilter = "[产品编号] = '" & GlobalProperties.Tables("借货记录").Current.Item("产品编号") & "'"
+            GlobalProperties.DataTables("库存统计").Load(True)
             Dim oldrow As Foxtable.DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & GlobalProperties.Tables("借货记录").Current.Item("产品编号") & "' ", "", 0)
             oldrow.Item("销售数量") = oldrow.Item("销售数量") + GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow.Item("剩余数量") = oldrow.Item("剩余数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow.Item("可用数量") = oldrow.Item("可用数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
 
+            GlobalProperties.DataTables("借货统计").LoadFilter = "[业主姓名] = '" & GlobalProperties.Tables("借货记录").Current.Item("业主姓名") & "'"
+            GlobalProperties.DataTables("借货统计").Load(True)
             Dim oldrow2 As Foxtable.DataRow = GlobalProperties.DataTables("借货统计").Find("[业主姓名] = '" & GlobalProperties.Tables("借货记录").Current.Item("业主姓名") & "'", "", 0)
             oldrow2.Item("归还数量") = oldrow2.Item("归还数量") + GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow2.Item("未还数量") = oldrow2.Item("未还数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
@@ -218,8 +224,8 @@ Partial Public Module UserCode
 
             Dim oldrow3 As Foxtable.DataRow = GlobalProperties.DataTables("借货记录").Find("[id] = '" & GlobalProperties.Tables("借货记录").Current.Item("id") & "'", "", 0)
             oldrow3.Item("还货日期") = DateTime.Today
-            oldrow3.Item("未还数量") = oldrow3.Item("未还数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow3.Item("归还数量") = oldrow3.Item("归还数量") + GlobalProperties.Tables("借货记录").Current.Item("未还数量")
+            oldrow3.Item("未还数量") = oldrow3.Item("未还数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow3.Item("小计") = Val(oldrow3.Item("小计")) - Val(GlobalProperties.Tables("借货记录").Current.Item("小计"))
             MessageBox.Show("成功将该过期借货记录转换成当天销售!", "系统提示")
             GlobalProperties.DataTables.Save()

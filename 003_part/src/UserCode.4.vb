@@ -178,6 +178,7 @@ Partial Public Module UserCode
             Else
                 Dim r As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & account.Replace("'", "''") & "' ")
                 r("用户密码") = Foxtable.EncryptFunction.MD5Encrypt(newpwd)
+                Foxtable.GlobalProperties.DataTables("账户管理").Save()
                 img.Image = GlobalProperties.GetImage("Images\5.png")
                 e.Form.Controls("提示").Text = ""
                 e.Form.Controls("成功").Text = "密码修改成功,请牢记!"
@@ -200,6 +201,7 @@ Partial Public Module UserCode
         Else
             Dim r As Foxtable.DataRow = Foxtable.GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & account.Replace("'", "''") & "' ")
             r("用户姓名") = e.Form.Controls("新用户名").Value
+            Foxtable.GlobalProperties.DataTables("账户管理").Save()
             img.Image = GlobalProperties.GetImage("Images\5.png")
             e.Form.Controls("提示").Text = ""
             e.Form.Controls("成功").Text = "输入新用户名修改成功!"

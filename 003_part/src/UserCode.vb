@@ -62,6 +62,7 @@ Partial Public Module UserCode
             Else
                 GlobalProperties.DataTables("库存统计").LoadFilter = " [产品编号] = '" & Replace(bar, "'", "''") & "'"
                 GlobalProperties.DataTables("库存统计").Load(True)
+                GlobalProperties.Tables("库存统计").Filter = ""
 
 
                 e.Form.Controls("Panel1").Enabled = True
@@ -144,6 +145,8 @@ Partial Public Module UserCode
                 scode = GlobalProperties.Tables("销售数据").Current("产品编号")
 
                 Dim r1 As Foxtable.DataRow
+                GlobalProperties.DataTables("库存统计").LoadFilter = "[产品编号] = '" & scode & "'"
+                GlobalProperties.DataTables("库存统计").Load(True)
                 r1 = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & scode & "' ", "", 0)
 
                 Dim num As Integer

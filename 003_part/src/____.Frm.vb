@@ -65,6 +65,8 @@ Partial Public Module UserCode
 
 
         '更新 库存统计 加 剩余 可用数量 + 归还数量 / 减 未还数量  / 减 押金 押金
+        GlobalProperties.DataTables("库存统计").LoadFilter = " [产品编号] = '" & Replace(GlobalProperties.Tables("借货记录").Current("产品编号") & "", "'", "''") & "'"
+        GlobalProperties.DataTables("库存统计").Load(True)
         Dim kc_dr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & Replace(GlobalProperties.Tables("借货记录").Current("产品编号") & "", "'", "''") & "' ", "", 0) '筛选出的 数据行  '转为字符串 连接
         ' Remaining and available stock both rise by the returned quantity, while the held deposit
         ' falls by the refund.

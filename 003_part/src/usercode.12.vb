@@ -181,7 +181,8 @@ Partial Public Module UserCode
             drjh("返还押金") = Val(drjh("返还押金")) - Val(Tables("还货记录").Current("返还押金"))
 
             Dim drkc As DataRow
-            ' This looks only at 库存统计 rows already loaded; this handler does not load the table.
+            DataTables("库存统计").LoadFilter = " [产品编号] = '" & Tables("还货记录").Current("产品编号") & "'"
+            DataTables("库存统计").Load(True)
             drkc = DataTables("库存统计").Find("[产品编号] = '" & Tables("还货记录").Current("产品编号") & "' ")
             ' The goods count as lent out again, so remaining and available stock drop by the
             ' returned quantity.
@@ -199,6 +200,7 @@ Partial Public Module UserCode
             ' The return record is deleted last, because every step above, including the summary
             ' text, still reads its values through Current.
             Tables("还货记录").Current.Delete()
+            DataTables.Save()
             MessageBox.Show("撤销该还货记录成功!", "提示")
         End If
     End Sub
@@ -232,6 +234,8 @@ Partial Public Module UserCode
             ' This uses the same trim characters as login, so the same account id is found.
             userid = userid.Trim(" "c, "登"c, "录"c, "账"c, "号"c, ":"c, "["c, "]"c)
             Dim dr As DataRow
+            DataTables("账户管理").LoadFilter = "[用户账号] = '" & userid.Replace("'", "''") & "'"
+            DataTables("账户管理").Load(True)
             dr = DataTables("账户管理").Find("[用户账号] = '" & userid.Replace("'", "''") & "' ")
             ' The account is marked offline before the main form closes and the program exits.
             dr("用户状态") = False
