@@ -6,6 +6,13 @@ Public Class LendingTests
         Return Stored(table).Select(filter).FirstOrDefault()
     End Function
 
+    ' The 还货 grid's 总计 row: 未还数量 and 小计.
+    Private Shared Function Total() As Object()
+        Dim view = DirectCast(C("还货", "Table1").BaseControl, DataGridView)
+        Dim last = view.Rows(view.Rows.Count - 1)
+        Return {last.Cells("未还数量").Value, last.Cells("小计").Value}
+    End Function
+
     Private Shared Sub Pick(form As String, grid As String, index As Integer)
         Dim view = DirectCast(C(form, grid).BaseControl, DataGridView)
         view.CurrentCell = view.Rows(index).Cells(0)
@@ -133,6 +140,7 @@ Public Class LendingTests
                 Click("主界面", "Button6")
                 Dim t = Tables("借货记录")
                 Assert.Equal({2, 3}, {t.Rows.Count, t.Rows.Count(True)})
+                Assert.Equal({5.0, 70.0}, Total())
                 Assert.Equal({"20 元", "未还数量: 3", "金额小计:54 元"}, {C("还货", "单价").Text, C("还货", "数量").Text, C("还货", "小计").Text})
                 Click("还货", "下一条")
                 Assert.Equal("未还数量: 2", C("还货", "数量").Text)
@@ -145,6 +153,7 @@ Public Class LendingTests
                 C("还货", "编号").Text = "A0"
                 Click("还货", "查询")
                 Assert.Equal("A001", t.Current("产品编号"))
+                Assert.Equal({3.0, 54.0}, Total())
                 C("还货", "业主姓名").Text = ""
                 C("还货", "编号").Text = ""
                 Click("还货", "查询")
@@ -179,6 +188,7 @@ Public Class LendingTests
                 Dim back = Row("还货记录", "")
                 Assert.Equal({CInt(loan("id")), 2, 36.0, "张三"}, {back("借货ID"), back("归还数量"), back("返还押金"), back("业主姓名")})
                 Assert.Equal(3, Tables("借货记录").Rows.Count(True))
+                Assert.Equal({3.0, 34.0}, Total())
                 C("还货", "归还数量").Text = "1"
                 Click("还货", "确定")
                 Assert.Equal(True, Row("借货记录", "[业主姓名] = '张三'")("完成状态"))

@@ -284,7 +284,7 @@ Public Class SalesTests
                 Assert.False(C("主界面", "当天数据汇总").Enabled)
                 Assert.Equal({"20", "3", "2", "1"}, {C("数据汇总", "Label2").Text, C("数据汇总", "Label4").Text, C("数据汇总", "Label6").Text, C("数据汇总", "Label8").Text})
                 Dim row = DataTables("数据汇总_Table1").Find("[产品编号] = 'A001'")
-                Assert.Equal({10, 3, 2, 1, 6, 60 - 36 + 18}, {row("进货_数量"), row("销售_数量"), row("借货_数量"), row("还货_数量"), row("库存_剩余数量"), row("库存_收入金额")})
+                Assert.Equal({10, 3, 2, 1, 6, 60.0 - 36 + 18}, {row("进货_数量"), row("销售_数量"), row("借货_数量"), row("还货_数量"), row("库存_剩余数量"), row("库存_收入金额")})
                 Assert.Equal(2, Tables("数据汇总_Table1").Rows.Count)
                 Click("数据汇总", "Button8")
                 Assert.True(File.Exists(Path.Combine("excel", "数据汇总.xls")))

@@ -28,6 +28,10 @@ Public Class StatisticsTests
                                "借销存统计|借销存统计|A001,A002,日用品 小计:,B001,食品 小计:,总计:", "未还统计|未还统计|A002,日用品 小计:,总计:",
                                "零库存统计|0库存统计|A002,日用品 小计:,总计:", "借出统计|借出统计|A002,[ 日用品 ] 小计:,总计:"}
                     Dim p = x.Split("|"c)
+                    C("库存统计", "TextBox2").Text = "Tom's"
+                    Click("库存统计", p(0))
+                    Assert.Equal("总计:", Shown())
+                    C("库存统计", "TextBox2").Text = ""
                     Click("库存统计", p(0))
                     Assert.Contains(p(1), C("库存统计", "统计类型").Text)
                     Assert.Equal(p(2), Shown())

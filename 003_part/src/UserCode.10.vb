@@ -161,8 +161,8 @@ Partial Public Module UserCode
                 .TreeVisible = False '隐藏树形列
                 .SpillNode = True '打开向下提起一个层级
                 Group.GroupOn = "*" '所有行分到同一组
-                Group.Aggregate = Foxtable.AggregateEnum.Count
-                ' The count aggregate is applied to both listed columns in the one all-rows group.
+                Group.Aggregate = Foxtable.AggregateEnum.Sum
+                ' The sum is applied to both listed columns in the one all-rows group.
                 Group.TotalOn = "未还数量,小计"
                 Group.Caption = "总计:"
                 .SubtotalGroups.Add(Group)

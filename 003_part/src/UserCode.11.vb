@@ -125,26 +125,28 @@ Partial Public Module UserCode
             ' filter1 starts as Nothing, and Nothing compares equal to "". Because of that, " And
             ' " is added only once an earlier clause exists.
             If .Value IsNot Nothing Then
-                filter1 = "产品类别 = '" & .Value & "'"
+                filter1 = "产品类别 = '" & Replace(.Value, "'", "''") & "'"
             End If
         End With
         '产品编号
         With e.Form.Controls("TextBox1")
             If .Value IsNot Nothing Then
                 If filter1 > "" Then filter1 = filter1 & " And "
-                filter1 = filter1 & "产品编号 like '%" & .Value & "%' "
+                filter1 = filter1 & "产品编号 like '%" & Replace(.Value, "'", "''") & "%' "
             End If
         End With
         '产品名称
         With e.Form.Controls("TextBox2")
             If .Value IsNot Nothing Then
                 If filter1 > "" Then filter1 = filter1 & " And "
-                filter1 = filter1 & "产品名称 like '%" & .Value & "%' "
+                filter1 = filter1 & "产品名称 like '%" & Replace(.Value, "'", "''") & "%' "
             End If
         End With
-        ' The table filter is replaced only when at least one criterion was entered.
+        ' With no criterion entered, the table filter is cleared.
         If filter1 > "" Then
             GlobalProperties.Tables("库存统计").Filter = filter1
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
         With GlobalProperties.Tables("库存统计")
             ' Redraw is held off while the groups are rebuilt and must be resumed below.
@@ -291,25 +293,27 @@ Partial Public Module UserCode
         Dim filter1 As String
         With e.Form.Controls("ComboBox1")
             If .Value IsNot Nothing Then
-                filter1 = "产品类别 = '" & .Value & "'"
+                filter1 = "产品类别 = '" & Replace(.Value, "'", "''") & "'"
             End If
         End With
         '产品编号
         With e.Form.Controls("TextBox1")
             If .Value IsNot Nothing Then
                 If filter1 > "" Then filter1 = filter1 & " And "
-                filter1 = filter1 & "产品编号 like '%" & .Value & "%' "
+                filter1 = filter1 & "产品编号 like '%" & Replace(.Value, "'", "''") & "%' "
             End If
         End With
         '产品名称
         With e.Form.Controls("TextBox2")
             If .Value IsNot Nothing Then
                 If filter1 > "" Then filter1 = filter1 & " And "
-                filter1 = filter1 & "产品名称 like '%" & .Value & "%' "
+                filter1 = filter1 & "产品名称 like '%" & Replace(.Value, "'", "''") & "%' "
             End If
         End With
         If filter1 > "" Then
             GlobalProperties.Tables("库存统计").Filter = filter1
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
         With GlobalProperties.Tables("库存统计")
             .StopRedraw()

@@ -18,7 +18,7 @@ Partial Public Module UserCode
         Dim comboBox = e.Form.Controls("ComboBox1")
         Dim cmbFilter As String
         If comboBox.Value IsNot Nothing Then
-            cmbFilter = "产品类别 = '" & comboBox.Value & "'"
+            cmbFilter = "产品类别 = '" & Replace(comboBox.Value, "'", "''") & "'"
         End If
         comboBox = Nothing
         Dim codeBox = e.Form.Controls("TextBox1")
@@ -26,7 +26,7 @@ Partial Public Module UserCode
             If cmbFilter > "" Then
                 cmbFilter += " And "
             End If
-            cmbFilter = cmbFilter & "产品编号 like '%" & codeBox.Value & "%' "
+            cmbFilter = cmbFilter & "产品编号 like '%" & Replace(codeBox.Value, "'", "''") & "%' "
         End If
         codeBox = Nothing
         Dim nameBox = e.Form.Controls("TextBox2")
@@ -34,11 +34,13 @@ Partial Public Module UserCode
             If cmbFilter > "" Then
                 cmbFilter += " And "
             End If
-            cmbFilter = cmbFilter & "产品名称 like '%" & nameBox.Value & "%' "
+            cmbFilter = cmbFilter & "产品名称 like '%" & Replace(nameBox.Value, "'", "''") & "%' "
         End If
         nameBox = Nothing
         If cmbFilter > "" Then
             GlobalProperties.Tables("库存统计").Filter = cmbFilter
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
 
         Dim Table As Table = GlobalProperties.Tables("库存统计")
@@ -77,12 +79,13 @@ Partial Public Module UserCode
 
         '获得选中的节点
         Dim node As Foxtable.WinForm.TreeNode = TreeView.SelectedNode
+        If node Is Nothing Then Exit Sub
 
         e.Form.Controls("Label4").Text = "*************** [ 修改产品类别 ] ***************"
         e.Form.Controls("增加").Visible = False
         e.Form.Controls("修改信息").Visible = True
         e.Form.Controls("产品类别").Value = node.FullPath
-        Dim sadr As Foxtable.DataRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] ='" & node.FullPath & "'")
+        Dim sadr As Foxtable.DataRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] ='" & Replace(node.FullPath, "'", "''") & "'")
 
         If GlobalProperties.Tables("库存统计").Rows.Count <> 0 Then
             e.Form.Controls("产品类别").Enabled = False
@@ -108,7 +111,7 @@ Partial Public Module UserCode
         Dim comboBox = e.Form.Controls("ComboBox1")
         Dim cmbFilter As String
         If comboBox.Value IsNot Nothing Then
-            cmbFilter = "产品类别 = '" & comboBox.Value & "'"
+            cmbFilter = "产品类别 = '" & Replace(comboBox.Value, "'", "''") & "'"
         End If
         comboBox = Nothing
         Dim codeBox = e.Form.Controls("TextBox1")
@@ -116,7 +119,7 @@ Partial Public Module UserCode
             If cmbFilter > "" Then
                 cmbFilter += " And "
             End If
-            cmbFilter = cmbFilter & "产品编号 like '%" & codeBox.Value & "%' "
+            cmbFilter = cmbFilter & "产品编号 like '%" & Replace(codeBox.Value, "'", "''") & "%' "
         End If
         codeBox = Nothing
         Dim nameBox = e.Form.Controls("TextBox2")
@@ -124,11 +127,13 @@ Partial Public Module UserCode
             If cmbFilter > "" Then
                 cmbFilter += " And "
             End If
-            cmbFilter = cmbFilter & "产品名称 like '%" & nameBox.Value & "%' "
+            cmbFilter = cmbFilter & "产品名称 like '%" & Replace(nameBox.Value, "'", "''") & "%' "
         End If
         nameBox = Nothing
         If cmbFilter > "" Then
             GlobalProperties.Tables("库存统计").Filter = cmbFilter
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
 
         Dim Table As Table = GlobalProperties.Tables("库存统计")
@@ -263,7 +268,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_cc194f2b(ByVal e As Foxtable.ControlEventArgs)
-        Dim username As String = GlobalProperties.Tables("账户管理").Current("用户账号")
+        Dim username As String
+        If GlobalProperties.Tables("账户管理").Current IsNot Nothing Then username = GlobalProperties.Tables("账户管理").Current("用户账号")
         Dim PictureBox13 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         Dim strr As System.Windows.Forms.DialogResult
         If GlobalProperties.Tables("账户管理").Rows.Count = Nothing Then

@@ -32,22 +32,22 @@ Partial Public Module UserCode
         ' f3 starts as Nothing, which compares as empty text, so " And " is only added once a
         ' condition exists. Example: category "A" and code "01" give "产品类别 = 'A' And 产品编号 like
         ' '%01%' ".
-        If Not f1 Is Nothing Then f3 = "产品类别 = '" & e.Form.Controls("ComboBox1").Value & "'"
+        If Not f1 Is Nothing Then f3 = "产品类别 = '" & Replace(e.Form.Controls("ComboBox1").Value, "'", "''") & "'"
         f1 = Nothing
         f1 = e.Form.Controls("TextBox1").Value
         If Not f1 Is Nothing Then
             If f3 > "" Then f3 = f3 & " And "
-            f3 = f3 & "产品编号 like '%" & e.Form.Controls("TextBox1").Value & "%' "
+            f3 = f3 & "产品编号 like '%" & Replace(e.Form.Controls("TextBox1").Value, "'", "''") & "%' "
         End If
         f1 = Nothing
         f1 = e.Form.Controls("TextBox2").Value
         If Not f1 Is Nothing Then
             If f3 > "" Then f3 = f3 & " And "
-            f3 = f3 & "产品名称 like '%" & e.Form.Controls("TextBox2").Value & "%' "
+            f3 = f3 & "产品名称 like '%" & Replace(e.Form.Controls("TextBox2").Value, "'", "''") & "%' "
         End If
         f1 = Nothing
-        ' When all three inputs are empty, the table keeps whatever Filter it already had.
-        If f3 > "" Then GlobalProperties.Tables("库存统计").Filter = f3
+        ' When all three inputs are empty, the previous Filter is cleared.
+        If f3 > "" Then GlobalProperties.Tables("库存统计").Filter = f3 Else GlobalProperties.Tables("库存统计").Filter = ""
         '----------------------------------------------------------------------------------------------------------
 
         '对表进行分组求和计算
@@ -217,8 +217,8 @@ Partial Public Module UserCode
 
                 e.Form.Controls("TreeView1").BuildTree("账户管理", "用户账号")
 
-                pic.Image = GlobalProperties.GetImage("Images\5.png")
                 pic.Image = GlobalProperties.GetImage("Images\exclamation.png")
+                pic.Image = GlobalProperties.GetImage("Images\5.png")
                 e.Form.Controls("提示").Text = ""
                 e.Form.Controls("成功").Text = "删除用户成功!"
             End If

@@ -170,7 +170,7 @@ Partial Public Module UserCode
         myPicture.Image = GlobalProperties.GetImage("")
         e.Form.Controls("ComboBox1").Value = e.Node.Text
         Dim TmpFind As Foxtable.DataRow
-        TmpFind = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" + e.Node.Text + "' ", "", 0)
+        TmpFind = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" + Replace(e.Node.Text, "'", "''") + "' ", "", 0)
         e.Form.Controls("信息提示").Text = "该类别产品: " + CStr(Val(TmpFind.Item("折扣")) * 100) + " 折"
         e.Form.Controls("PictureBox17").Visible = False
 
@@ -215,9 +215,9 @@ Partial Public Module UserCode
             oldrow.Item("剩余数量") = oldrow.Item("剩余数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow.Item("可用数量") = oldrow.Item("可用数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
 
-            GlobalProperties.DataTables("借货统计").LoadFilter = "[业主姓名] = '" & GlobalProperties.Tables("借货记录").Current.Item("业主姓名") & "'"
+            GlobalProperties.DataTables("借货统计").LoadFilter = "[业主姓名] = '" & Replace(GlobalProperties.Tables("借货记录").Current.Item("业主姓名"), "'", "''") & "'"
             GlobalProperties.DataTables("借货统计").Load(True)
-            Dim oldrow2 As Foxtable.DataRow = GlobalProperties.DataTables("借货统计").Find("[业主姓名] = '" & GlobalProperties.Tables("借货记录").Current.Item("业主姓名") & "'", "", 0)
+            Dim oldrow2 As Foxtable.DataRow = GlobalProperties.DataTables("借货统计").Find("[业主姓名] = '" & Replace(GlobalProperties.Tables("借货记录").Current.Item("业主姓名"), "'", "''") & "'", "", 0)
             oldrow2.Item("归还数量") = oldrow2.Item("归还数量") + GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow2.Item("未还数量") = oldrow2.Item("未还数量") - GlobalProperties.Tables("借货记录").Current.Item("未还数量")
             oldrow2.Item("返还押金") = Val(oldrow2.Item("返还押金")) + Val(GlobalProperties.Tables("借货记录").Current.Item("小计"))
@@ -240,23 +240,25 @@ Partial Public Module UserCode
         Dim FilterString As String
         With e.Form.Controls("ComboBox1")
             If .Value IsNot Nothing Then
-                FilterString = "产品类别 = '" & .Value & "'"
+                FilterString = "产品类别 = '" & Replace(.Value, "'", "''") & "'"
             End If
         End With
         With e.Form.Controls("TextBox1")
             If .Value IsNot Nothing Then
                 If FilterString > "" Then FilterString = FilterString + " And "
-                FilterString = FilterString + "产品编号 like '%" & .Value & "%' "
+                FilterString = FilterString + "产品编号 like '%" & Replace(.Value, "'", "''") & "%' "
             End If
         End With
         With e.Form.Controls("TextBox2")
             If .Value IsNot Nothing Then
                 If FilterString > "" Then FilterString = FilterString + " And "
-                FilterString = FilterString + "产品名称 like '%" & .Value & "%' "
+                FilterString = FilterString + "产品名称 like '%" & Replace(.Value, "'", "''") & "%' "
             End If
         End With
         If FilterString > "" Then
             GlobalProperties.Tables("库存统计").Filter = FilterString
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
         With GlobalProperties.Tables("库存统计")
             .StopRedraw()

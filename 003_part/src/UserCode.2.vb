@@ -110,7 +110,7 @@ Partial Public Module UserCode
             ' The account whose rights are written is the grid's current row, not the one typed in
             ' the entry fields.
             Dim FormName As String = GlobalProperties.Tables("账户管理").Current("用户账号")
-            Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & FormName & "' ", "", 0)
+            Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Replace(FormName, "'", "''") & "' ", "", 0)
 
             '赋值
             If Product1.Checked = True Then
@@ -254,7 +254,7 @@ Partial Public Module UserCode
         '首先获取<单选下拉>下拉框的值
         Dim ComboBox As Object = e.Form.Controls("ComboBox1")
         If ComboBox.Value IsNot Nothing Then
-            TempStr = "产品类别 = '" & ComboBox.Value & "'"
+            TempStr = "产品类别 = '" & Replace(ComboBox.Value, "'", "''") & "'"
         End If
         ComboBox = Nothing
 
@@ -266,7 +266,7 @@ Partial Public Module UserCode
                 TempStr = TempStr & " And "
             End If
             ' The %...% pattern matches the typed text anywhere in the product number.
-            TempStr = TempStr & "产品编号 like '%" & TextBox.Value & "%' "
+            TempStr = TempStr & "产品编号 like '%" & Replace(TextBox.Value, "'", "''") & "%' "
         End If
         TextBox = Nothing
 
@@ -275,14 +275,16 @@ Partial Public Module UserCode
             If TempStr > "" Then
                 TempStr = TempStr & " And "
             End If
-            TempStr = TempStr & "产品名称 like '%" & TextBox.Value & "%' "
+            TempStr = TempStr & "产品名称 like '%" & Replace(TextBox.Value, "'", "''") & "%' "
         End If
         TextBox = Nothing
 
 
-        ' With no criteria entered, the table's filter is left as it was from the previous run.
+        ' With no criteria entered, the previous run's filter is cleared.
         If TempStr > "" Then
             GlobalProperties.Tables("库存统计").Filter = TempStr
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
 
         With GlobalProperties.Tables("库存统计")

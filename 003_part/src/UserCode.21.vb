@@ -30,9 +30,11 @@ Partial Public Module UserCode
                 filter &= "产品名称 like '%" & CStr(.Value).Replace("'", "''") & "%' "
             End If
         End With
-        ' With no criteria, the table keeps whatever Filter it already had.
+        ' With no criteria, the previous Filter is cleared.
         If filter > "" Then
             GlobalProperties.Tables("库存统计").Filter = filter
+        Else
+            GlobalProperties.Tables("库存统计").Filter = ""
         End If
 
         With GlobalProperties.Tables("库存统计")

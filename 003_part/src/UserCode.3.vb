@@ -79,6 +79,7 @@ Public Module UserCode
                 aa = e.Form.Controls("PictureBox16")
                 aa.Image = GetImage("Images\Clear Green Button.png")
                 e.Form.Controls("信息提示").Text = "删除产品入库信息成功!"
+                e.Form.Controls("Panel1").Enabled = False
             End If
 
         End If
@@ -161,7 +162,7 @@ Public Module UserCode
 			.Add("库存_剩余数量", GetType(System.Int32), "IsNull([进货_数量],0) - ISNULL([销售_数量],0) - ISNULL([借货_数量],0) + ISNULL([还货_数量],0)")
 			' Income counts sales, minus deposits taken on loans, plus deposits paid back.
 			' Example: sales 500, deposits 100, refunds 40 gives 440.
-			.Add("库存_收入金额", GetType(System.Int32), "ISNULL([销售_金额],0) - ISNULL([借货_押金],0) + ISNULL([还货_返还押金],0)")
+			.Add("库存_收入金额", GetType(System.Double), "ISNULL([销售_金额],0) - ISNULL([借货_押金],0) + ISNULL([还货_返还押金],0)")
 		End With
 		Tables("数据汇总_Table1").AutoSizeCols(2)
 

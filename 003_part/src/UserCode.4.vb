@@ -87,6 +87,7 @@ Partial Public Module UserCode
     Public Sub Click_2e68a3b2(ByVal e As Foxtable.ControlEventArgs)
         Dim tv As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
         Dim n As Foxtable.WinForm.TreeNode = tv.SelectedNode
+        If n Is Nothing Then Exit Sub
         Dim a As Foxtable.DataRow
         Dim r As DialogResult
         r = MessageBox.Show("确定要删除[ " & n.FullPath & " ]类别吗?", "确认提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)

@@ -210,9 +210,9 @@ Partial Public Module UserCode
         ' Deeper nodes match neither case and keep the previous filter.
         Select Case e.Node.Level
             Case 0
-                GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & tempArray(0) & "'"
+                GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & Replace(tempArray(0), "'", "''") & "'"
             Case 1
-                GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & tempArray(0) & "' And [产品类别] = '" & tempArray(1) & "'"
+                GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & Replace(tempArray(0), "'", "''") & "' And [产品类别] = '" & Replace(tempArray(1), "'", "''") & "'"
         End Select
         Dim table As Foxtable.Table = GlobalProperties.Tables("借货记录")
         ' Redraw is suspended while the subtotals are rebuilt and is resumed below.

@@ -66,7 +66,7 @@ Partial Public Module UserCode
         ' Selecting a deeper node keeps whatever account filter was set before.
         Select Case e.Node.Level
             Case 0
-                Tables("账户管理").Filter = "[用户账号] = '" & a(0) & "'"
+                Tables("账户管理").Filter = "[用户账号] = '" & Replace(a(0), "'", "''") & "'"
         End Select
 
         picture = e.Form.Controls("PictureBox13")

@@ -35,7 +35,7 @@ Partial Public Module UserCode
         ' The current stock row's category must match a row in the category table, because its
         ' discount is read below.
         ChanPinLeiBie = GlobalProperties.Tables("入库记录").Current("产品类别")
-        ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & ChanPinLeiBie & "' ", "", 0)
+        ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(ChanPinLeiBie, "'", "''") & "' ", "", 0)
 
         LSXiaoShouDanJia = CType(GlobalProperties.Tables("入库记录").Current("销售单价"), String)
         CChanPinXiaoShouDanJia = CType(GlobalProperties.Tables("入库记录").Current("促销单价"), String)
@@ -157,11 +157,11 @@ Partial Public Module UserCode
         Select Case e.Node.Level
             Case 0
                 ' The first part of the node's full path is its top-level category name.
-                GlobalProperties.Tables("库存统计").Filter = "[产品类别] = '" & str(0) & "'"
+                GlobalProperties.Tables("库存统计").Filter = "[产品类别] = '" & Replace(str(0), "'", "''") & "'"
 
         End Select
         CType(e, Foxtable.ControlEventArgs).Form.Controls("类别信息").Text = e.Node.Text
-        ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & e.Node.Text & "' ", "", 0)
+        ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(e.Node.Text, "'", "''") & "' ", "", 0)
         ' A discount of 0.8 is shown as 80.
         CType(e, Foxtable.ControlEventArgs).Form.Controls("折扣信息").Text = CType(Val(ChanPinLeiBieDatarow("折扣")) * 100, String) & " 折"
         CType(e, Foxtable.ControlEventArgs).Form.Controls("Label4").Text = "*************** [ 添加产品类别 ] ***************"

@@ -325,7 +325,7 @@ Partial Public Module UserCode
         Ttable.TreeVisible = False
         Ttable.SpillNode = True
         Tgroup = New SubtotalGroup
-        Tgroup.Aggregate = AggregateEnum.Count
+        Tgroup.Aggregate = AggregateEnum.Sum
         Tgroup.GroupOn = "*"
         Tgroup.TotalOn = "未还数量,小计"
         Tgroup.Caption = "总计:"

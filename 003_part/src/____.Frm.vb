@@ -107,7 +107,7 @@ Partial Public Module UserCode
         tbl.SpillNode = True    '分组溢出式
         '***************************************小计***********************************************
         Dim Group As New SubtotalGroup
-        Group.Aggregate = AggregateEnum.Count  '计数计算
+        Group.Aggregate = AggregateEnum.Sum  '求和计算
         Group.GroupOn = "*" '凡有第一行重复数据 全部合一组
         Group.TotalOn = "未还数量,小计" '汇总列
         Group.Caption = "总计:"
