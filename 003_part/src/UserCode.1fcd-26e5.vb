@@ -30,18 +30,18 @@ Partial Public Module UserCode
     End Sub
     '智能解决图片
     Public Sub TextChanged_20b2414d(ByVal e As Foxtable.ControlEventArgs)
-        Dim PictureBox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+        Dim PictureBox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
         ' An empty path clears the hint image; the hint text is cleared with it.
         PictureBox.Image = GlobalProperties.GetImage("")
         e.Form.Controls("信息提示").Text = ""
     End Sub
     Public Sub Enter_20b2414d(ByVal e As Foxtable.ControlEventArgs)
-        Dim PictureBox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox8"), Foxtable.WinForm.PictureBox)
+        Dim PictureBox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox8")
         PictureBox.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
 
     Public Sub Leave_20b2414d(ByVal e As Foxtable.ControlEventArgs)
-        Dim PictureBox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox8"), Foxtable.WinForm.PictureBox)
+        Dim PictureBox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox8")
         PictureBox.Image = GlobalProperties.GetImage("Images\b (23).png")
     End Sub
     '只能输入数字，电话等
@@ -78,7 +78,7 @@ Partial Public Module UserCode
         e.Form.Controls("增加").Visible = True
         e.Form.Controls("修改").Visible = False
         '智能提示
-        Dim PictureBox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim PictureBox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         PictureBox.Image = GlobalProperties.GetImage("")
 
         e.Form.Controls("提示").Text = ""
@@ -88,7 +88,7 @@ Partial Public Module UserCode
     '修改
     Public Sub Click_20ed22dc(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim PictureBox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim PictureBox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         ' This checks the grid, not the data table, so Current below always has a row to read.
         If GlobalProperties.Tables("账户管理").Rows.Count = 0 Then
             PictureBox.Image = GlobalProperties.GetImage("Images\exclamation.png")

@@ -39,7 +39,7 @@ Partial Public Module UserCode
             e.Form.Controls("收到现金").Enabled = False
         ElseIf e.sender.Text.Length >= 4 Then
             Dim jgbh As String
-            jgbh = CStr(e.sender.Text)
+            jgbh = e.sender.Text
             ' Single quotes are doubled so a code containing one stays inside the quoted filter
             ' literal, e.g. A'B becomes A''B.
             Dim jgbhFilter As String = jgbh.Replace("'", "''")
@@ -139,7 +139,7 @@ Partial Public Module UserCode
                     ' This is the only branch that enables quantity entry. Cash stays cleared and
                     ' disabled on every path in this method.
                     e.Form.Controls("数量").Enabled = True
-                    Dim pic As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox2"), Foxtable.WinForm.PictureBox)
+                    Dim pic As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox2")
                     pic.Image = GlobalProperties.GetImage("Images\b (21).png")
                     Dim cx As String
                     ' The promotion flag is read from the stock summary row, but the promotion

@@ -37,26 +37,26 @@ Partial Public Module UserCode
         ChanPinLeiBie = GlobalProperties.Tables("入库记录").Current("产品类别")
         ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(ChanPinLeiBie, "'", "''") & "' ", "", 0)
 
-        LSXiaoShouDanJia = CType(GlobalProperties.Tables("入库记录").Current("销售单价"), String)
-        CChanPinXiaoShouDanJia = CType(GlobalProperties.Tables("入库记录").Current("促销单价"), String)
+        LSXiaoShouDanJia = GlobalProperties.Tables("入库记录").Current("销售单价")
+        CChanPinXiaoShouDanJia = GlobalProperties.Tables("入库记录").Current("促销单价")
 
-        DeDanDiZhe = CType(ChanPinLeiBieDatarow("折扣"), String)
+        DeDanDiZhe = ChanPinLeiBieDatarow("折扣")
 
         If GlobalProperties.Tables("入库记录").Current("促销") = True Then
             ' Promotional total is the promotional price times quantity plus 10%, e.g. price 20,
             ' quantity 3 gives 20 × 3 × 1.1 = 66.
-            TotalMoney = CType(Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia) * 1.1, String)
-            Saved = CType(Val(CChanPinXiaoShouDanJia), String)
+            TotalMoney = Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia) * 1.1
+            Saved = Val(CChanPinXiaoShouDanJia)
             ' The allowance is that extra 10%: 66 − 20 × 3 = 6. BuTie on the next line is the same
             ' figure and is the one shown.
-            YunShuBuTie = CType(Val(TotalMoney) - Val(CChanPinXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text), String)
-            BuTie = CType(Val(TotalMoney) - Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia), String)
+            YunShuBuTie = Val(TotalMoney) - Val(CChanPinXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text)
+            BuTie = Val(TotalMoney) - Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia)
         Else
             ' The category discount is a multiplier, e.g. price 50, quantity 2, discount 0.8 gives
             ' 80, and Saved becomes the unit price 40.
-            TotalMoney = CType(Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe), String)
-            Saved = CType(Val(LSXiaoShouDanJia) * Val(DeDanDiZhe), String)
-            YunShuBuTie = CType(Val(TotalMoney) - Val(Saved) * Val(e.Form.Controls("出售数量").Text), String)
+            TotalMoney = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe)
+            Saved = Val(LSXiaoShouDanJia) * Val(DeDanDiZhe)
+            YunShuBuTie = Val(TotalMoney) - Val(Saved) * Val(e.Form.Controls("出售数量").Text)
             BuTie = "0"
         End If
 
@@ -66,7 +66,7 @@ Partial Public Module UserCode
         If e.Sender.Text = "零售" Then
 
             e.Form.Controls("折后单价").Text = LSXiaoShouDanJia & " 元"
-            e.Form.Controls("总金额").Text = CType(Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text), String) & " 元"
+            e.Form.Controls("总金额").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) & " 元"
             e.Form.Controls("已优惠").Text = "0 元"
             e.Form.Controls("促销单价").Text = "不享受"
             e.Form.Controls("运输补贴").Text = "0 元"
@@ -78,12 +78,12 @@ Partial Public Module UserCode
 
         ElseIf e.Sender.Text = "VIP会员" Then
 
-            e.Form.Controls("折后单价").Text = CType(Val(LSXiaoShouDanJia) * Val(DeDanDiZhe), String) & " 元"
+            e.Form.Controls("折后单价").Text = Val(LSXiaoShouDanJia) * Val(DeDanDiZhe) & " 元"
             e.Form.Controls("促销单价").Text = "不享受"
             e.Form.Controls("运输补贴").Text = "0 元"
-            e.Form.Controls("总金额").Text = CType(Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe), String) & " 元"
+            e.Form.Controls("总金额").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe) & " 元"
             e.Form.Controls("收到现金").value = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe)
-            e.Form.Controls("已优惠").Text = CType(Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) - Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe), String) & " 元"
+            e.Form.Controls("已优惠").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) - Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe) & " 元"
             e.Form.Controls("错误提示").Text = "应收金额: " & e.Form.Controls("总金额").Text
             e.Form.Controls("产品提示").Text = ""
             e.Form.Controls("提示").Text = ""
@@ -95,7 +95,7 @@ Partial Public Module UserCode
 
             ' The saving is the retail total minus the charged unit price times quantity, e.g. 50
             ' × 2 − 40 × 2 = 20.
-            e.Form.Controls("已优惠").Text = CType(Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) - Val(Saved) * Val(e.Form.Controls("出售数量").Text), String) & " 元"
+            e.Form.Controls("已优惠").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) - Val(Saved) * Val(e.Form.Controls("出售数量").Text) & " 元"
             e.Form.Controls("运输补贴").Text = BuTie & " 元"
 
 
@@ -160,16 +160,16 @@ Partial Public Module UserCode
                 GlobalProperties.Tables("库存统计").Filter = "[产品类别] = '" & Replace(str(0), "'", "''") & "'"
 
         End Select
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("类别信息").Text = e.Node.Text
+        e.Form.Controls("类别信息").Text = e.Node.Text
         ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(e.Node.Text, "'", "''") & "' ", "", 0)
         ' A discount of 0.8 is shown as 80.
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("折扣信息").Text = CType(Val(ChanPinLeiBieDatarow("折扣")) * 100, String) & " 折"
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("Label4").Text = "*************** [ 添加产品类别 ] ***************"
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("产品类别").Enabled = True
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("产品类别").Value = ""
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("折扣").Value = ""
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("增加").Visible = True
-        CType(e, Foxtable.ControlEventArgs).Form.Controls("修改信息").Visible = False
+        e.Form.Controls("折扣信息").Text = Val(ChanPinLeiBieDatarow("折扣")) * 100 & " 折"
+        e.Form.Controls("Label4").Text = "*************** [ 添加产品类别 ] ***************"
+        e.Form.Controls("产品类别").Enabled = True
+        e.Form.Controls("产品类别").Value = ""
+        e.Form.Controls("折扣").Value = ""
+        e.Form.Controls("增加").Visible = True
+        e.Form.Controls("修改信息").Visible = False
 
         t = GlobalProperties.Tables("库存统计")
         With t

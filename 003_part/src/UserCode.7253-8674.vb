@@ -31,7 +31,7 @@ Partial Public Module UserCode
 
                 ' One Save writes the changes to both tables together.
                 GlobalProperties.DataTables.Save()
-                Dim picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+                Dim picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
                 picturebox.Image = GlobalProperties.GetImage("Images\Clear Green Button.png")
                 e.Form.Controls("信息提示").Text = "产品 解除冻结 成功,可以正常使用!"
             End If
@@ -50,7 +50,7 @@ Partial Public Module UserCode
                 row2("冻结下架") = True
 
                 GlobalProperties.DataTables.Save()
-                Dim picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+                Dim picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
                 picturebox.Image = GlobalProperties.GetImage("Images\Clear Green Button.png")
                 e.Form.Controls("信息提示").Text = "产品 冻结下架 成功,已禁止使用!"
             End If
@@ -81,7 +81,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_79133855(ByVal e As Foxtable.ControlEventArgs)
-        Dim Picturebox13 As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim Picturebox13 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         ' With no accounts, the edit fields stay locked and only the tree and selection panel stay
         ' usable.
         If GlobalProperties.Tables("账户管理").Rows.Count = 0 Then
@@ -126,7 +126,7 @@ Partial Public Module UserCode
         e.Form.Controls("原密码").Value = ""
         e.Form.Controls("新密码").Value = ""
         e.Form.Controls("新用户名").Enabled = False
-        Dim picturebox13 As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim picturebox13 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         picturebox13.Image = GlobalProperties.GetImage("")
         e.Form.Controls("提示").Text = ""
         e.Form.Controls("成功").Text = ""
@@ -141,13 +141,13 @@ Partial Public Module UserCode
     Public Sub Enter_7ca624e0(ByVal e As Foxtable.ControlEventArgs)
         e.Form.Controls("TextBox7").Value = ""
         e.Form.Controls("TextBox7").Enabled = False
-        Dim picturebox10 As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox10"), Foxtable.WinForm.PictureBox)
+        Dim picturebox10 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox10")
         picturebox10.Image = GlobalProperties.GetImage("Images\b (23).png")
     End Sub
 
     Public Sub AfterLoad_7d5af0ac(ByVal e As Foxtable.FormEventArgs)
         If True Then
-            Dim datepicker As Foxtable.WinForm.DateTimePicker = CType(e.Form.Controls("DateTimePicker1"), Foxtable.WinForm.DateTimePicker)
+            Dim datepicker As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
             datepicker.Value = Date.Today
             ' Only loans with unreturned quantity are loaded, so the totals and the tree cover
             ' outstanding items only.
@@ -185,7 +185,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Enter_7ec0d781(ByVal e As Foxtable.ControlEventArgs)
-        Dim picturebox13 As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim picturebox13 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         picturebox13.Image = GlobalProperties.GetImage("")
         e.Form.Controls("提示").Text = ""
         e.Form.Controls("成功").Text = ""
@@ -218,12 +218,12 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Enter_7ffd3e69(ByVal e As Foxtable.ControlEventArgs)
-        Dim picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox7"), Foxtable.WinForm.PictureBox)
+        Dim picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox7")
         picturebox.Image = GlobalProperties.GetImage("Images\ico2.gif")
     End Sub
 
     Public Sub Leave_7ffd3e69(ByVal e As Foxtable.ControlEventArgs)
-        Dim picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox7"), Foxtable.WinForm.PictureBox)
+        Dim picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox7")
         picturebox.Image = GlobalProperties.GetImage("Images\b (22).png")
     End Sub
 
@@ -235,7 +235,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Enter_86746b7b(ByVal e As Foxtable.ControlEventArgs)
-        Dim picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         picturebox.Image = GlobalProperties.GetImage("")
         e.Form.Controls("提示").Text = ""
         e.Form.Controls("成功").Text = ""

@@ -20,7 +20,7 @@ Partial Public Module UserCode
         ' counts only these rows.
         GlobalProperties.DataTables("借货记录").LoadFilter = " [到期日期] < #" & Date.Today & "# and [借出数量] <> [归还数量]"
         GlobalProperties.DataTables("借货记录").Load(True)
-        CType(e.Form.Controls("DateTimePicker1"), WinForm.DateTimePicker).Value = Date.Today
+        e.Form.Controls("DateTimePicker1").Value = Date.Today
         e.Form.Controls("姓名").Text = "登录账号: " & "[" & GlobalProperties.Tables("账户管理").Current("用户账号") & "]"
         e.Form.Controls("日期").Text = "登录日期: " & Date.Today
         If GlobalProperties.Tables("账户管理").Current("产品销售") = True Then
@@ -189,7 +189,7 @@ Partial Public Module UserCode
         GlobalProperties.DataTables("库存统计").Load(True)
         GlobalProperties.DataTables("借货记录").LoadFilter = "[id] Is NULL"
         GlobalProperties.DataTables("借货记录").Load(True)
-        CType(e.Form.Controls("DateTimePicker1"), WinForm.DateTimePicker).Value = Date.Today
+        e.Form.Controls("DateTimePicker1").Value = Date.Today
         e.Form.Controls("Label6").Text = "未知"
         e.Form.Controls("Label4").Text = "未知"
         e.Form.Controls("销售").Text = "未知"
@@ -209,7 +209,7 @@ Partial Public Module UserCode
     '产品销售窗体 数量控件_进入 <Enter>
     '在控件获得焦点时发生
     Public Sub Enter_90be76f6(ByVal e As Foxtable.ControlEventArgs)
-        CType(e.Form.Controls("PictureBox13"), WinForm.PictureBox).Image = GlobalProperties.GetImage("")
+        e.Form.Controls("PictureBox13").Image = GlobalProperties.GetImage("")
         e.Form.Controls("提示").Text = ""
         e.Form.Controls("成功").Text = ""
     End Sub

@@ -170,9 +170,9 @@ Partial Public Module UserCode
             Dim drjh As DataRow
             ' Single quotes are doubled so an owner name with an apostrophe does not break the
             ' filter.
-            DataTables("借货统计").LoadFilter = " [业主姓名] = '" & CStr(Tables("还货记录").Current("业主姓名") & "").Replace("'", "''") & "'"
+            DataTables("借货统计").LoadFilter = " [业主姓名] = '" & (Tables("还货记录").Current("业主姓名") & "").Replace("'", "''") & "'"
             DataTables("借货统计").Load(True)
-            drjh = DataTables("借货统计").Find("[业主姓名] = '" & CStr(Tables("还货记录").Current("业主姓名") & "").Replace("'", "''") & "' ")
+            drjh = DataTables("借货统计").Find("[业主姓名] = '" & (Tables("还货记录").Current("业主姓名") & "").Replace("'", "''") & "' ")
             drjh("完成状态") = False
             ' The per-owner summary gets the same reversal, and its refunded deposit drops by this
             ' return's amount.

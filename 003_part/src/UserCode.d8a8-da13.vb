@@ -38,65 +38,65 @@ Partial Public Module UserCode
         UserName = UserName.Trim(New Char() {"登"c, "录"c, "账"c, "号"c, "["c, "]"c, ":"c, " "c})
 
 
-        Dim Ctl As Foxtable.WinForm.DateTimePicker = CType(e.Form.Controls("DateTimePicker1"), Foxtable.WinForm.DateTimePicker)
+        Dim Ctl As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
         Dim StartDay As Date = Date.Today
         Dim EndDay As Date = StartDay.AddYears(3)
-        Dim RadioButton1 As Foxtable.WinForm.RadioButton = CType(e.Form.Controls("RadioButton1"), Foxtable.WinForm.RadioButton)
-        Dim RadioButton2 As Foxtable.WinForm.RadioButton = CType(e.Form.Controls("RadioButton2"), Foxtable.WinForm.RadioButton)
+        Dim RadioButton1 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton1")
+        Dim RadioButton2 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton2")
         PromotionPrice = e.Form.Controls("TextBox7").Value
         EndDate = e.Form.Controls("DateTimePicker1").Value
 
         ' Each check shows the same image and message, then returns. Only the first empty field,
         ' in this order, is reported.
         If ProductID = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入产品编号,不能为空!"
             Return
         End If
 
         If ProductName = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入产品名称,不能为空!"
             Return
         End If
 
         If Source = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入产品来源,不能为空!"
             Return
         End If
 
         If NetWeight = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入产品净重量(克),不能为空!"
             Return
         End If
 
         If WeightType = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入产品RP类别,不能为空!"
             Return
         End If
 
         If ProductPrice = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入零售单价,不能为空!"
             Return
         ElseIf RadioButton1.Checked = True AndAlso PromotionPrice = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入促销单价,不能为空!"
             Return
         End If
 
         If e.Form.Controls("数量").Value = "" Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入入库数量,不能为空!"
             Return
@@ -104,13 +104,13 @@ Partial Public Module UserCode
 
         ' EndDate is Nothing when the picker holds no date.
         If EndDate Is Nothing Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请选择有效日期,不能为空!"
             Return
 
         ElseIf StartDay >= Ctl.Value Then
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "有效日期必须大于当天日期!!"
             Return
@@ -195,7 +195,7 @@ Partial Public Module UserCode
             e.Form.Controls("TextBox7").Enabled = False
             e.Form.Controls("TextBox7").Value = ""
             e.Form.Controls("Panel1").Enabled = True
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\Clear Green Button.png")
             e.Form.Controls("信息提示").Text = "产品入库成功!"
 
@@ -270,7 +270,7 @@ Partial Public Module UserCode
             e.Form.Controls("TextBox6").Enabled = True
             e.Form.Controls("数量").Enabled = True
             e.Form.Controls("DateTimePicker1").Enabled = True
-            Dim Picturebox As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+            Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\Clear Green Button.png")
             e.Form.Controls("信息提示").Text = "产品入库成功!"
 

@@ -128,18 +128,18 @@ Partial Public Module UserCode
     End Sub
 
     Sub TextChanged_ea96e9b2(ByVal e As ControlEventArgs)
-        CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox).Image = GlobalProperties.GetImage("") '恢复原图标
+        e.Form.Controls("PictureBox16").Image = GlobalProperties.GetImage("") '恢复原图标
 
         e.Form.Controls("信息提示").Text = ""
     End Sub
 
     Sub Enter_ea96e9b2(ByVal e As ControlEventArgs)
-        CType(e.Form.Controls("PictureBox9"), Foxtable.WinForm.PictureBox).Image = GlobalProperties.GetImage("Images\32 (18).png")
+        e.Form.Controls("PictureBox9").Image = GlobalProperties.GetImage("Images\32 (18).png")
 
     End Sub
 
     Sub Leave_ea96e9b2(ByVal e As ControlEventArgs)
-        CType(e.Form.Controls("PictureBox9"), Foxtable.WinForm.PictureBox).Image = GlobalProperties.GetImage("Images\b (23).png") '恢复原图标
+        e.Form.Controls("PictureBox9").Image = GlobalProperties.GetImage("Images\b (23).png") '恢复原图标
     End Sub
 
     Sub KeyPress_ea96e9b2(ByVal e As ControlKeyPressEventArgs)
@@ -198,7 +198,7 @@ Partial Public Module UserCode
 
     Sub Click_ec2aa9ba(ByVal e As ControlEventArgs) '删除用户的事件
         Dim dr As DialogResult '声明一个对话框返回值
-        Dim pic As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox13"), Foxtable.WinForm.PictureBox)
+        Dim pic As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         If GlobalProperties.Tables("账户管理").Rows.Count = 0 Then
             pic.Image = GlobalProperties.GetImage("Images\exclamation.png")
             e.Form.Controls("提示").Text = "请先选择要删除的用户!"

@@ -61,16 +61,16 @@ Partial Public Module UserCode
             Dim checkbox_system_set As Foxtable.WinForm.CheckBox
             Dim checkbox_create_report As Foxtable.WinForm.CheckBox
             '   赋值
-            checkbox_product_sale = CType(e.Form.Controls("产品销售"), Foxtable.WinForm.CheckBox)
-            checkbox_stock_query = CType(e.Form.Controls("库存查询"), Foxtable.WinForm.CheckBox)
-            checkbox_stock_total = CType(e.Form.Controls("库存统计"), Foxtable.WinForm.CheckBox)
-            checkbox_goods_storage = CType(e.Form.Controls("商品入库"), Foxtable.WinForm.CheckBox)
-            checkbox_borrow_produce = CType(e.Form.Controls("借货登记"), Foxtable.WinForm.CheckBox)
-            checkbox_owner_give = CType(e.Form.Controls("业主还货"), Foxtable.WinForm.CheckBox)
-            checkbox_borrow_manage = CType(e.Form.Controls("借货管理"), Foxtable.WinForm.CheckBox)
-            checkbox_goods_manage = CType(e.Form.Controls("商品管理"), Foxtable.WinForm.CheckBox)
-            checkbox_system_set = CType(e.Form.Controls("系统设置"), Foxtable.WinForm.CheckBox)
-            checkbox_create_report = CType(e.Form.Controls("生成报表"), Foxtable.WinForm.CheckBox)
+            checkbox_product_sale = e.Form.Controls("产品销售")
+            checkbox_stock_query = e.Form.Controls("库存查询")
+            checkbox_stock_total = e.Form.Controls("库存统计")
+            checkbox_goods_storage = e.Form.Controls("商品入库")
+            checkbox_borrow_produce = e.Form.Controls("借货登记")
+            checkbox_owner_give = e.Form.Controls("业主还货")
+            checkbox_borrow_manage = e.Form.Controls("借货管理")
+            checkbox_goods_manage = e.Form.Controls("商品管理")
+            checkbox_system_set = e.Form.Controls("系统设置")
+            checkbox_create_report = e.Form.Controls("生成报表")
             '   创建新的用户数据
             '   获取数据表
             foundrows = GlobalProperties.DataTables("账户管理").AddNew(1)
@@ -166,7 +166,7 @@ Partial Public Module UserCode
 
     '##########################################################################################################
     Public Sub AfterSelectNode_f36fb723(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim myPicture As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+        Dim myPicture As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
         myPicture.Image = GlobalProperties.GetImage("")
         e.Form.Controls("ComboBox1").Value = e.Node.Text
         Dim TmpFind As Foxtable.DataRow
@@ -293,18 +293,18 @@ Partial Public Module UserCode
         e.Form.Close()
     End Sub
     Public Sub TextChanged_fb615de1(ByVal e As Foxtable.ControlEventArgs)
-        Dim myPicture As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox16"), Foxtable.WinForm.PictureBox)
+        Dim myPicture As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
         myPicture.Image = GlobalProperties.GetImage("")
         e.Form.Controls("信息提示").Text = ""
 
     End Sub
 
     Public Sub Leave_fb615de1(ByVal e As Foxtable.ControlEventArgs)
-        Dim myPicture As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox5"), Foxtable.WinForm.PictureBox)
+        Dim myPicture As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox5")
         myPicture.Image = GlobalProperties.GetImage("Images\b (23).png")
     End Sub
     Public Sub Enter_fb615de1(ByVal e As Foxtable.ControlEventArgs)
-        Dim myPicture As Foxtable.WinForm.PictureBox = CType(e.Form.Controls("PictureBox5"), Foxtable.WinForm.PictureBox)
+        Dim myPicture As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox5")
         myPicture.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
 End Module
