@@ -146,14 +146,12 @@ Partial Public Module UserCode
             e.Form.Controls("ComboBox1").Enabled = True
             e.Form.Controls("DateTimePicker1").Enabled = True
             e.Form.Controls("DateTimePicker2").Enabled = True
-            Dim date1, date2, date4 As DateTime
-            Dim year, month, days As Integer
+            Dim date1, date2 As DateTime
+            Dim year, month As Integer
             date1 = Date.Today
             year = date1.Year
             month = date1.Month
-            days = DateTime.DaysInMonth(year, month)
             date2 = New DateTime(year, month, 1)
-            date4 = New DateTime(year, month, days)
             rqa.Value = date2
             rqb.Value = date1
         End If

@@ -14,8 +14,6 @@ Imports System.Windows.Forms
 
 Partial Public Module UserCode
 
-#Region " 自动生成的代码 "
-
     Public Sub TextChanged_2f9dd160(ByVal e As Foxtable.ControlEventArgs)
         If e.Sender.Text = "" Then
             e.Form.Controls("客户类型").Enabled = False
@@ -235,8 +233,6 @@ Partial Public Module UserCode
         ' This scrolls to the last row, which holds the grand total.
         table.ShowCell(table.Rows.Count() - 1, 0)
     End Sub
-
-#End Region
 
 
 End Module

@@ -352,8 +352,6 @@ Partial Public Module UserCode
         ' purchase record.
         If result = DialogResult.OK Then
 
-            Dim 编号 As String = Tables("入库记录").Current("产品编号")
-
             Dim RadioButton1 As WinForm.RadioButton = e.Form.Controls("RadioButton1")
             Dim RadioButton2 As WinForm.RadioButton = e.Form.Controls("RadioButton2")
 

@@ -17,7 +17,6 @@ Partial Public Module UserCode
 
         Dim TotalMoney As String
         Dim DeDanDiZhe As String
-        Dim YunShuBuTie As String
         Dim Saved As String
         Dim BuTie As String
 
@@ -47,16 +46,13 @@ Partial Public Module UserCode
             ' quantity 3 gives 20 × 3 × 1.1 = 66.
             TotalMoney = Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia) * 1.1
             Saved = Val(CChanPinXiaoShouDanJia)
-            ' The allowance is that extra 10%: 66 − 20 × 3 = 6. BuTie on the next line is the same
-            ' figure and is the one shown.
-            YunShuBuTie = Val(TotalMoney) - Val(CChanPinXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text)
+            ' The allowance is that extra 10%: 66 − 20 × 3 = 6.
             BuTie = Val(TotalMoney) - Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia)
         Else
             ' The category discount is a multiplier, e.g. price 50, quantity 2, discount 0.8 gives
             ' 80, and Saved becomes the unit price 40.
             TotalMoney = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe)
             Saved = Val(LSXiaoShouDanJia) * Val(DeDanDiZhe)
-            YunShuBuTie = Val(TotalMoney) - Val(Saved) * Val(e.Form.Controls("出售数量").Text)
             BuTie = "0"
         End If
 

@@ -146,40 +146,38 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_7d5af0ac(ByVal e As Foxtable.FormEventArgs)
-        If True Then
-            Dim datepicker As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
-            datepicker.Value = Date.Today
-            ' Only loans with unreturned quantity are loaded, so the totals and the tree cover
-            ' outstanding items only.
-            GlobalProperties.DataTables("借货记录").LoadFilter = " [未还数量] <> 0 "
-            GlobalProperties.DataTables("借货记录").Load(True)
-            With GlobalProperties.Tables("借货记录")
-                .StopRedraw() '停止重绘表格
-                .SubtotalGroups.Clear() '清空分组
-                Dim Group As New Foxtable.SubtotalGroup()
-                .GroupAboveData = False '显示分组总计
-                .TreeVisible = False '隐藏树形列
-                .SpillNode = True '打开向下提起一个层级
-                Group.GroupOn = "*" '所有行分到同一组
-                Group.Aggregate = Foxtable.AggregateEnum.Sum
-                ' The sum is applied to both listed columns in the one all-rows group.
-                Group.TotalOn = "未还数量,小计"
-                Group.Caption = "总计:"
-                .SubtotalGroups.Add(Group)
-                .Subtotal(False) '不按树形计算总计
-                .ResumeRedraw() '继续重绘表格
-                ' Rows.Count(True) is used to find the last row for positioning, rather than the
-                ' plain row count.
-                .ShowCell(.Rows.Count(True) - 1, 0) '当前定位到最后一行
-            End With
-            ' The tree is built after the filtered load, so it has one level per borrower, then
-            ' per category within that borrower.
-            e.Form.Controls("TreeView1").BuildTree("借货记录", "业主姓名|产品类别")
-            ' With no outstanding loans there is nothing to return, so the quantity entry is
-            ' disabled.
-            If GlobalProperties.Tables("借货记录").Rows.Count = 0 Then
-                e.Form.Controls("归还数量").Enabled = False
-            End If
+        Dim datepicker As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
+        datepicker.Value = Date.Today
+        ' Only loans with unreturned quantity are loaded, so the totals and the tree cover
+        ' outstanding items only.
+        GlobalProperties.DataTables("借货记录").LoadFilter = " [未还数量] <> 0 "
+        GlobalProperties.DataTables("借货记录").Load(True)
+        With GlobalProperties.Tables("借货记录")
+            .StopRedraw() '停止重绘表格
+            .SubtotalGroups.Clear() '清空分组
+            Dim Group As New Foxtable.SubtotalGroup()
+            .GroupAboveData = False '显示分组总计
+            .TreeVisible = False '隐藏树形列
+            .SpillNode = True '打开向下提起一个层级
+            Group.GroupOn = "*" '所有行分到同一组
+            Group.Aggregate = Foxtable.AggregateEnum.Sum
+            ' The sum is applied to both listed columns in the one all-rows group.
+            Group.TotalOn = "未还数量,小计"
+            Group.Caption = "总计:"
+            .SubtotalGroups.Add(Group)
+            .Subtotal(False) '不按树形计算总计
+            .ResumeRedraw() '继续重绘表格
+            ' Rows.Count(True) is used to find the last row for positioning, rather than the
+            ' plain row count.
+            .ShowCell(.Rows.Count(True) - 1, 0) '当前定位到最后一行
+        End With
+        ' The tree is built after the filtered load, so it has one level per borrower, then
+        ' per category within that borrower.
+        e.Form.Controls("TreeView1").BuildTree("借货记录", "业主姓名|产品类别")
+        ' With no outstanding loans there is nothing to return, so the quantity entry is
+        ' disabled.
+        If GlobalProperties.Tables("借货记录").Rows.Count = 0 Then
+            e.Form.Controls("归还数量").Enabled = False
         End If
 
     End Sub

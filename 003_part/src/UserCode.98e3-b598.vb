@@ -118,9 +118,7 @@ Partial Public Module UserCode
             Dim dt As DateTime = Date.Today
             Dim y As Integer = dt.Year
             Dim m As Integer = dt.Month
-            Dim days As Integer = DateTime.DaysInMonth(y, m)
             Dim bdt As DateTime = New DateTime(y, m, 1)
-            Dim edt As DateTime = New DateTime(y, m, days)
             dtp1.Value = bdt
             dtp2.Value = dt
         End If

@@ -159,10 +159,6 @@ Partial Public Module UserCode
 
 
         Dim p13 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13") '提示图片
-        Dim cName As String = "" '当前用户账号
-        If GlobalProperties.Tables("账户管理").Current IsNot Nothing Then
-            cName = GlobalProperties.Tables("账户管理").Current("用户账号")
-        End If
         If GlobalProperties.Tables("账户管理").Rows.Count = 0 Then
             p13.Image = GlobalProperties.GetImage("Images\exclamation.png")
             e.Form.Controls("提示").Text = "请先选择要修改权限的用户!"

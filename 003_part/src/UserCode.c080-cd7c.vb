@@ -5,8 +5,6 @@ Imports Foxtable
 Partial Public Module UserCode
 
 
-#Region "==================[库存管理]=================="
-
     Public Sub Click_c080f41f(ByVal e As Foxtable.ControlEventArgs)
         e.Form.Controls("统计类型").Text = "☆☆☆[ 统计类型-<已过期商品统计> ]☆☆☆"
 
@@ -101,8 +99,6 @@ Partial Public Module UserCode
     Public Sub Click_c5cc6802(ByVal e As Foxtable.ControlEventArgs)
         e.Form.Controls("统计类型").Text = "☆☆☆[ 统计类型-<借销存统计> ]☆☆☆"
 
-        Dim DateA As Date = Date.Today()
-        Dim DateB As Date = DateA.AddDays(90)
         GlobalProperties.DataTables("库存统计").LoadFilter = " [id] >= 0"
         GlobalProperties.DataTables("库存统计").Load(True)
 
@@ -272,7 +268,7 @@ Partial Public Module UserCode
         If GlobalProperties.Tables("账户管理").Current IsNot Nothing Then username = GlobalProperties.Tables("账户管理").Current("用户账号")
         Dim PictureBox13 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         Dim strr As System.Windows.Forms.DialogResult
-        If GlobalProperties.Tables("账户管理").Rows.Count = Nothing Then
+        If GlobalProperties.Tables("账户管理").Rows.Count = 0 Then
             PictureBox13.Image = GlobalProperties.GetImage("Images\exclamation.png")
             e.Form.Controls("提示").Text = "请先选择要重置密码的用户!"
             e.Form.Controls("成功").Text = ""
@@ -305,9 +301,6 @@ Partial Public Module UserCode
         Dim PictureBox10 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox10")
         PictureBox10.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
-
-
-#End Region
 
 
 End Module
