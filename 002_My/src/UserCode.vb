@@ -25,14 +25,14 @@ Public Module UserCode
                 GlobalProperties.Forms("借货").Controls("数量").Enabled = False
             Else
                 '找出相应的产品类别并在相应的窗口中显示相应内容
-                Dim leibie As String
-                leibie = GlobalProperties.Tables("库存统计").Current("产品类别")
-                Dim xianzai As Foxtable.DataRow
+                Dim category As String
+                category = GlobalProperties.Tables("库存统计").Current("产品类别")
+                Dim categoryRow As Foxtable.DataRow
                 ' Single quotes in the category name are doubled so a name containing an
                 ' apostrophe cannot end the filter string early.
-                xianzai = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" + Replace(leibie, "'", "''") + "' ", "", 0)
+                categoryRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" + Replace(category, "'", "''") + "' ", "", 0)
                 ' A discount of 8 shows as "8 折".
-                GlobalProperties.Forms("借货").Controls("折扣率").Text = xianzai("折扣") & " 折"
+                GlobalProperties.Forms("借货").Controls("折扣率").Text = categoryRow("折扣") & " 折"
                 GlobalProperties.Forms("借货").Controls("成功").Text = ""
                 GlobalProperties.Forms("借货").Controls("错误").Text = ""
                 GlobalProperties.Forms("借货").Controls("销售").Text = GlobalProperties.Tables("库存统计").Current("销售单价") & " 元"

@@ -141,19 +141,19 @@ Partial Public Module UserCode
 
 
             If dlgResult = Windows.Forms.DialogResult.OK Then
-                Dim scode As String
-                scode = GlobalProperties.Tables("销售数据").Current("产品编号")
+                Dim productCode As String
+                productCode = GlobalProperties.Tables("销售数据").Current("产品编号")
 
-                Dim r1 As Foxtable.DataRow
-                GlobalProperties.DataTables("库存统计").LoadFilter = "[产品编号] = '" & scode & "'"
+                Dim stockRow As Foxtable.DataRow
+                GlobalProperties.DataTables("库存统计").LoadFilter = "[产品编号] = '" & productCode & "'"
                 GlobalProperties.DataTables("库存统计").Load(True)
-                r1 = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & scode & "' ", "", 0)
+                stockRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & productCode & "' ", "", 0)
 
                 Dim num As Integer
                 num = GlobalProperties.Tables("销售数据").Current("数量")
-                r1("销售数量") = r1("销售数量") - num
-                r1("剩余数量") = r1("剩余数量") + num
-                r1("可用数量") = r1("可用数量") + num
+                stockRow("销售数量") = stockRow("销售数量") - num
+                stockRow("剩余数量") = stockRow("剩余数量") + num
+                stockRow("可用数量") = stockRow("可用数量") + num
 
 
                 GlobalProperties.Tables("销售数据").Current.Delete()
@@ -222,11 +222,11 @@ Partial Public Module UserCode
 
     '修改按钮
     Public Sub Click_150f3812(ByVal e As Foxtable.ControlEventArgs)
-        Dim ncode As String
-        ncode = e.Form.Controls("产品类别").Value
+        Dim categoryName As String
+        categoryName = e.Form.Controls("产品类别").Value
 
-        Dim RowT As Foxtable.DataRow
-        Dim RowT2 As Foxtable.DataRow
+        Dim existingRow As Foxtable.DataRow
+        Dim categoryRow As Foxtable.DataRow
 
         Dim Tree As Foxtable.WinForm.TreeView
         Tree = e.Form.Controls("TreeView1")
@@ -235,7 +235,7 @@ Partial Public Module UserCode
         node = Tree.SelectedNode
 
 
-        If ncode = "" Then
+        If categoryName = "" Then
             Windows.Forms.MessageBox.Show("请输入类别名称,不能留空!", "警告", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
             e.Cancel = True
         ElseIf e.Form.Controls("折扣").Value = "" Then
@@ -245,19 +245,19 @@ Partial Public Module UserCode
             Windows.Forms.MessageBox.Show("类别折扣必须大于 0 小于 1 ", "警告", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
             e.Cancel = True
         Else
-            If ncode <> node.FullPath Then
-                RowT = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(ncode, "'", "''") & "' ", "", 0)
+            If categoryName <> node.FullPath Then
+                existingRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(categoryName, "'", "''") & "' ", "", 0)
 
-                If Not RowT Is Nothing Then
-                    Windows.Forms.MessageBox.Show("系统中已存在[ " & ncode & " ]的类别名称,不能重复!", "警告", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
+                If Not existingRow Is Nothing Then
+                    Windows.Forms.MessageBox.Show("系统中已存在[ " & categoryName & " ]的类别名称,不能重复!", "警告", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
                     e.Cancel = True
                 Else
 
 
-                    RowT2 = GlobalProperties.DataTables("产品类别").Find("[类别名称] ='" & Replace(node.FullPath, "'", "''") & "'", "", 0)
+                    categoryRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] ='" & Replace(node.FullPath, "'", "''") & "'", "", 0)
 
-                    RowT2("类别名称") = ncode
-                    RowT2("折扣") = e.Form.Controls("折扣").Value
+                    categoryRow("类别名称") = categoryName
+                    categoryRow("折扣") = e.Form.Controls("折扣").Value
                     GlobalProperties.DataTables("产品类别").Save()
                     GlobalProperties.DataTables("产品类别").LoadFilter = ""
                     GlobalProperties.DataTables("产品类别").Load(True)
@@ -274,9 +274,9 @@ Partial Public Module UserCode
                 End If
             Else
 
-                RowT2 = GlobalProperties.DataTables("产品类别").Find("[类别名称] ='" & Replace(node.FullPath, "'", "''") & "'", "", 0)
+                categoryRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] ='" & Replace(node.FullPath, "'", "''") & "'", "", 0)
 
-                RowT2("折扣") = e.Form.Controls("折扣").Value
+                categoryRow("折扣") = e.Form.Controls("折扣").Value
                 GlobalProperties.DataTables("产品类别").Save()
                 GlobalProperties.DataTables("产品类别").LoadFilter = ""
                 GlobalProperties.DataTables("产品类别").Load(True)
@@ -300,23 +300,23 @@ Partial Public Module UserCode
     Public Sub Click_177ba9dd(ByVal e As Foxtable.ControlEventArgs)
 
         Dim bar As String
-        Dim name As String
-        Dim value As String
+        Dim owner As String
+        Dim field As String
         Dim Tgroup As Foxtable.SubtotalGroup
         Dim Ttable As Foxtable.Table
-        name = e.Form.Controls("业主姓名").Value
+        owner = e.Form.Controls("业主姓名").Value
         bar = e.Form.Controls("编号").Value
-        value = e.Form.Controls("ComboBox1").Value
-        If name = "" AndAlso bar = "" Then
+        field = e.Form.Controls("ComboBox1").Value
+        If owner = "" AndAlso bar = "" Then
             GlobalProperties.Tables("借货记录").Filter = "[id] >= 0 And [未还数量] <> 0 "
-        ElseIf name = "" AndAlso value = "产品编号" Then
+        ElseIf owner = "" AndAlso field = "产品编号" Then
             GlobalProperties.Tables("借货记录").Filter = "[产品编号] like '%" & Replace(bar, "'", "''") & "%' "
-        ElseIf name = "" AndAlso value = "产品名称" Then
+        ElseIf owner = "" AndAlso field = "产品名称" Then
             GlobalProperties.Tables("借货记录").Filter = "[产品名称] like '%" & Replace(bar, "'", "''") & "%' "
-        ElseIf name <> "" AndAlso value = "产品编号" Then
-            GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & Replace(name, "'", "''") & "' And [产品编号] like '%" & Replace(bar, "'", "''") & "%' "
-        ElseIf name <> "" AndAlso value = "产品名称" Then
-            GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & Replace(name, "'", "''") & "' And [产品名称] like '%" & Replace(bar, "'", "''") & "%' "
+        ElseIf owner <> "" AndAlso field = "产品编号" Then
+            GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & Replace(owner, "'", "''") & "' And [产品编号] like '%" & Replace(bar, "'", "''") & "%' "
+        ElseIf owner <> "" AndAlso field = "产品名称" Then
+            GlobalProperties.Tables("借货记录").Filter = "[业主姓名] = '" & Replace(owner, "'", "''") & "' And [产品名称] like '%" & Replace(bar, "'", "''") & "%' "
         End If
         Ttable = GlobalProperties.Tables("借货记录")
         Ttable.StopRedraw()

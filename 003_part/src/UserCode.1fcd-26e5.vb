@@ -4,19 +4,18 @@ Imports Foxtable
 Partial Public Module UserCode
     '检查是否有登录权限
     Public Sub Click_1fcd4604(ByVal e As Foxtable.ControlEventArgs)
-        Dim FormName As String = e.Form.Controls("姓名").Text
-        Dim fLoadWinName As String = FormName
+        Dim LoginLabel As String = e.Form.Controls("姓名").Text
         ' Trim removes any of these characters from both ends, not the whole prefix. For example,
         ' "登录账号: [abc]" becomes "abc". An account that itself starts or ends with one of these
         ' characters would lose it too.
         Dim TrimChars() As Char = {"登", "录", "账", "号", "[", "]", ":", " "}
-        Dim fLoadWinAccount As String = fLoadWinName.Trim(TrimChars)  '登录账号
+        Dim Account As String = LoginLabel.Trim(TrimChars)  '登录账号
         ' Quotes are doubled so an account containing ' stays inside the literal. Load(True) then
         ' reloads just this account's row, so the rights checked are the stored ones rather than a
         ' cached copy.
-        GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & fLoadWinAccount.Replace("'", "''") & "'"
+        GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & Account.Replace("'", "''") & "'"
         GlobalProperties.DataTables("账户管理").Load(True)
-        Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & fLoadWinAccount.Replace("'", "''") & "'", "", 0)
+        Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Account.Replace("'", "''") & "'", "", 0)
 
         ' Only the 库存统计 flag grants access to the summary form. The summary button is disabled
         ' before that form opens.
@@ -96,24 +95,24 @@ Partial Public Module UserCode
             e.Form.Controls("成功").Text = ""
         Else
 
-            Dim Product1 As Foxtable.WinForm.CheckBox = e.Form.Controls("产品销售")
-            Dim Product2 As Foxtable.WinForm.CheckBox = e.Form.Controls("库存查询")
-            Dim Product3 As Foxtable.WinForm.CheckBox = e.Form.Controls("库存统计")
-            Dim Product4 As Foxtable.WinForm.CheckBox = e.Form.Controls("商品入库")
-            Dim Product5 As Foxtable.WinForm.CheckBox = e.Form.Controls("借货登记")
-            Dim Product6 As Foxtable.WinForm.CheckBox = e.Form.Controls("业主还货")
-            Dim Product7 As Foxtable.WinForm.CheckBox = e.Form.Controls("借货管理")
-            Dim Product8 As Foxtable.WinForm.CheckBox = e.Form.Controls("商品管理")
-            Dim Product9 As Foxtable.WinForm.CheckBox = e.Form.Controls("系统设置")
-            Dim Product10 As Foxtable.WinForm.CheckBox = e.Form.Controls("生成报表")
+            Dim checkbox_product_sale As Foxtable.WinForm.CheckBox = e.Form.Controls("产品销售")
+            Dim checkbox_stock_query As Foxtable.WinForm.CheckBox = e.Form.Controls("库存查询")
+            Dim checkbox_stock_total As Foxtable.WinForm.CheckBox = e.Form.Controls("库存统计")
+            Dim checkbox_goods_storage As Foxtable.WinForm.CheckBox = e.Form.Controls("商品入库")
+            Dim checkbox_borrow_produce As Foxtable.WinForm.CheckBox = e.Form.Controls("借货登记")
+            Dim checkbox_owner_give As Foxtable.WinForm.CheckBox = e.Form.Controls("业主还货")
+            Dim checkbox_borrow_manage As Foxtable.WinForm.CheckBox = e.Form.Controls("借货管理")
+            Dim checkbox_goods_manage As Foxtable.WinForm.CheckBox = e.Form.Controls("商品管理")
+            Dim checkbox_system_set As Foxtable.WinForm.CheckBox = e.Form.Controls("系统设置")
+            Dim checkbox_create_report As Foxtable.WinForm.CheckBox = e.Form.Controls("生成报表")
 
             ' The account whose rights are written is the grid's current row, not the one typed in
             ' the entry fields.
-            Dim FormName As String = GlobalProperties.Tables("账户管理").Current("用户账号")
-            Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Replace(FormName, "'", "''") & "' ", "", 0)
+            Dim Account As String = GlobalProperties.Tables("账户管理").Current("用户账号")
+            Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Replace(Account, "'", "''") & "' ", "", 0)
 
             '赋值
-            If Product1.Checked = True Then
+            If checkbox_product_sale.Checked = True Then
                 FindRow("产品销售") = True
             Else
                 FindRow("产品销售") = False
@@ -121,7 +120,7 @@ Partial Public Module UserCode
 
             ' 库存查询 and 销售明细 share one checkbox, so the two rights are always stored with the same
             ' value.
-            If Product2.Checked = True Then
+            If checkbox_stock_query.Checked = True Then
                 FindRow("库存查询") = True
                 FindRow("销售明细") = True
             Else
@@ -129,48 +128,48 @@ Partial Public Module UserCode
                 FindRow("销售明细") = False
             End If
 
-            If Product3.Checked = True Then
+            If checkbox_stock_total.Checked = True Then
                 FindRow("库存统计") = True
             Else
                 FindRow("库存统计") = False
             End If
-            If Product4.Checked = True Then
+            If checkbox_goods_storage.Checked = True Then
                 FindRow("商品入库") = True
             Else
                 FindRow("商品入库") = False
             End If
 
-            If Product5.Checked = True Then
+            If checkbox_borrow_produce.Checked = True Then
                 FindRow("借货登记") = True
             Else
                 FindRow("借货登记") = False
             End If
 
-            If Product6.Checked = True Then
+            If checkbox_owner_give.Checked = True Then
                 FindRow("业主还货") = True
             Else
                 FindRow("业主还货") = False
             End If
 
-            If Product7.Checked = True Then
+            If checkbox_borrow_manage.Checked = True Then
                 FindRow("借货管理") = True
             Else
                 FindRow("借货管理") = False
             End If
 
-            If Product8.Checked = True Then
+            If checkbox_goods_manage.Checked = True Then
                 FindRow("商品管理") = True
             Else
                 FindRow("商品管理") = False
             End If
 
-            If Product9.Checked = True Then
+            If checkbox_system_set.Checked = True Then
                 FindRow("系统设置") = True
             Else
                 FindRow("系统设置") = False
             End If
 
-            If Product10.Checked = True Then
+            If checkbox_create_report.Checked = True Then
                 FindRow("生成报表") = True
             Else
                 FindRow("生成报表") = False
@@ -181,7 +180,7 @@ Partial Public Module UserCode
             GlobalProperties.DataTables("账户管理").Save()
             PictureBox.Image = GlobalProperties.GetImage("Images\5.png")
             e.Form.Controls("提示").Text = ""
-            e.Form.Controls("成功").Text = "恭喜你! 修改[ " & FormName & " ] 的用户权限成功,下次登录生效!"
+            e.Form.Controls("成功").Text = "恭喜你! 修改[ " & Account & " ] 的用户权限成功,下次登录生效!"
             '按钮处理
             e.Form.Controls("登录账号").Value = ""  '按钮状态恢复
             e.Form.Controls("用户名称").Value = ""
@@ -193,16 +192,16 @@ Partial Public Module UserCode
             e.Form.Controls("登录密码").Enabled = True
             e.Form.Controls("重复密码").Enabled = True
 
-            Product1.Checked = False
-            Product2.Checked = False
-            Product3.Checked = False
-            Product4.Checked = False
-            Product5.Checked = False
-            Product6.Checked = False
-            Product7.Checked = False
-            Product8.Checked = False
-            Product9.Checked = False
-            Product10.Checked = False
+            checkbox_product_sale.Checked = False
+            checkbox_stock_query.Checked = False
+            checkbox_stock_total.Checked = False
+            checkbox_goods_storage.Checked = False
+            checkbox_borrow_produce.Checked = False
+            checkbox_owner_give.Checked = False
+            checkbox_borrow_manage.Checked = False
+            checkbox_goods_manage.Checked = False
+            checkbox_system_set.Checked = False
+            checkbox_create_report.Checked = False
             e.Form.Controls("增加").Visible = True
             e.Form.Controls("修改").Visible = False
         End If
@@ -212,13 +211,12 @@ Partial Public Module UserCode
     Public Sub Click_222ef534(ByVal e As Foxtable.ControlEventArgs)
         ' The account is read from the main form's label, so that form must be open when this
         ' runs.
-        Dim FormName As String = GlobalProperties.Forms("主界面").Controls("姓名").Text
-        Dim fLoadWinName As String = FormName
+        Dim LoginLabel As String = GlobalProperties.Forms("主界面").Controls("姓名").Text
         Dim TrimChars() As Char = {"登", "录", "账", "号", "[", "]", ":", " "}
-        Dim fLoadWinAccount As String = fLoadWinName.Trim(TrimChars)  '登录账号
-        GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & fLoadWinAccount.Replace("'", "''") & "'"
+        Dim Account As String = LoginLabel.Trim(TrimChars)  '登录账号
+        GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & Account.Replace("'", "''") & "'"
         GlobalProperties.DataTables("账户管理").Load(True)
-        Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & fLoadWinAccount.Replace("'", "''") & "'", "", 0)
+        Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Account.Replace("'", "''") & "'", "", 0)
 
         ' The permission check comes before the empty-table check, so a user without the right
         ' never sees the data message.

@@ -166,21 +166,21 @@ Public Module UserCode
 		End With
 		Tables("数据汇总_Table1").AutoSizeCols(2)
 
-        Dim i As Int32
-        Dim lenquer As Int32
-        Dim cc As Int32
-        Dim kk As Int32
+        Dim stockInCount As Int32
+        Dim saleCount As Int32
+        Dim lentCount As Int32
+        Dim returnCount As Int32
 
         ' These totals cover every loaded row, so they follow the same date range and code filter
         ' as the grouped table.
-        i = DataTables("入库记录").Compute("Sum(入库数量)")
-        lenquer = DataTables("销售数据").Compute("Sum(数量)")
-        cc = DataTables("借货记录").Compute("Sum(借出数量)")
-        kk = DataTables("还货记录").Compute("Sum(归还数量)")
-        e.Form.Controls("Label2").Text = i
-        e.Form.Controls("Label4").Text = lenquer
-        e.Form.Controls("Label6").Text = cc
-        e.Form.Controls("Label8").Text = kk
+        stockInCount = DataTables("入库记录").Compute("Sum(入库数量)")
+        saleCount = DataTables("销售数据").Compute("Sum(数量)")
+        lentCount = DataTables("借货记录").Compute("Sum(借出数量)")
+        returnCount = DataTables("还货记录").Compute("Sum(归还数量)")
+        e.Form.Controls("Label2").Text = stockInCount
+        e.Form.Controls("Label4").Text = saleCount
+        e.Form.Controls("Label6").Text = lentCount
+        e.Form.Controls("Label8").Text = returnCount
 
     End Sub
 

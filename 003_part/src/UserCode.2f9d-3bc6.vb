@@ -74,13 +74,13 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Enter_2f9dd160(ByVal e As Foxtable.ControlEventArgs)
-        Dim 销售数量 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox3")
-        销售数量.Image = GlobalProperties.GetImage("Images\32 (18).png")
+        Dim PictureBox3 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox3")
+        PictureBox3.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
 
     Public Sub Leave_2f9dd160(ByVal e As Foxtable.ControlEventArgs)
-        Dim 销售数量 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox3")
-        销售数量.Image = GlobalProperties.GetImage("Images\b (21).png")
+        Dim PictureBox3 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox3")
+        PictureBox3.Image = GlobalProperties.GetImage("Images\b (21).png")
     End Sub
 
     Public Sub KeyPress_2f9dd160(ByVal e As Foxtable.ControlKeyPressEventArgs)
@@ -177,15 +177,15 @@ Partial Public Module UserCode
 
     Public Sub Click_3a5cdbe1(ByVal e As Foxtable.ControlEventArgs)
         Dim TodayDate As Date = Date.Today
-        Dim UsersCombinedName As String = e.Form.Controls("姓名").Text
+        Dim Account As String = e.Form.Controls("姓名").Text
         ' Trim removes any of these characters from both ends, not the prefix as one piece, so an
         ' account name that starts or ends with one of them loses it too.
-        UsersCombinedName = UsersCombinedName.Trim("登录账号[]: ".ToCharArray())
+        Account = Account.Trim("登录账号[]: ".ToCharArray())
         Dim dr0 As Foxtable.DataRow
         Dim dr As Foxtable.DataRow
-        GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & Replace(UsersCombinedName, "'", "''") & "'"
+        GlobalProperties.DataTables("账户管理").LoadFilter = "[用户账号] = '" & Replace(Account, "'", "''") & "'"
         GlobalProperties.DataTables("账户管理").Load(True)
-        dr0 = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Replace(UsersCombinedName, "'", "''") & "'", "", 0)
+        dr0 = GlobalProperties.DataTables("账户管理").Find("[用户账号] = '" & Replace(Account, "'", "''") & "'", "", 0)
         GlobalProperties.DataTables("借货记录").LoadFilter = " [借货日期] = #" & TodayDate & "# "
         GlobalProperties.DataTables("借货记录").Load(True)
         dr = GlobalProperties.DataTables("借货记录").Find("[借货日期] = #" & TodayDate & "# ", "", 0)

@@ -6,29 +6,29 @@ Partial Public Module UserCode
     Public Sub TextChanged_3f472314(ByVal e As ControlEventArgs)  '不清除自己赋值给文本框的地址 影响查询
 
         ' Clears the same hint icon and message that the new-loan reset clears.
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("")
+        Dim PictureBox16 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16") '获取控件
+        PictureBox16.Image = GlobalProperties.GetImage("")
         e.Form.Controls("信息提示").Text = ""
     End Sub
 
 	'控件的Enter事件 (鼠标进入时 效果)
     Public Sub Enter_3f472314(ByVal e As ControlEventArgs)
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox12") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("Images\32 (18).png")
+        Dim PictureBox12 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox12") '获取控件
+        PictureBox12.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
 
 	'控件的Leave事件 (离开时 效果)
     Public Sub Leave_3f472314(ByVal e As ControlEventArgs)
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox12") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("Images\b (23).png")
+        Dim PictureBox12 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox12") '获取控件
+        PictureBox12.Image = GlobalProperties.GetImage("Images\b (23).png")
     End Sub
 
 	'控件的Click事件 (点击归还 事件)
     Public Sub Click_41c4a88e(ByVal e As ControlEventArgs)
-        Dim price As String = e.Form.Controls("小计提示").Text
+        Dim refund As String = e.Form.Controls("小计提示").Text
         ' String.Trim takes the literal as a set of characters and strips any of them from both
         ' ends, not the phrase itself, e.g. "应退还金额: 12.5 元" becomes "12.5".
-        price = price.Trim("应退还金额: 元".ToCharArray())  '去除空格 文本
+        refund = refund.Trim("应退还金额: 元".ToCharArray())  '去除空格 文本
 
         Dim _num As Integer = e.Form.Controls("归还数量").Value
         '开始 更新 数据
@@ -43,7 +43,7 @@ Partial Public Module UserCode
         jh_dr("未还数量") = Val(jh_dr("未还数量")) - Val(_num)
         jh_dr("归还数量") = Val(jh_dr("归还数量")) + Val(_num)
         ' The refund is taken off this loan's subtotal, so 小计 always shows the deposit still held.
-        jh_dr("小计") = Val(jh_dr("小计")) - Val(price)
+        jh_dr("小计") = Val(jh_dr("小计")) - Val(refund)
         jh_dr("还货日期") = e.Form.Controls("DateTimePicker1").Value
 
         '更新 借货统计 减 未还数量 + 归还数量  / 返还押金
@@ -61,7 +61,7 @@ Partial Public Module UserCode
         End If
         jt_dr("归还数量") = Val(jt_dr("归还数量")) + Val(_num)
         jt_dr("未还数量") = Val(jt_dr("未还数量")) - Val(_num)
-        jt_dr("返还押金") = Val(jt_dr("返还押金")) + Val(price)
+        jt_dr("返还押金") = Val(jt_dr("返还押金")) + Val(refund)
 
 
         '更新 库存统计 加 剩余 可用数量 + 归还数量 / 减 未还数量  / 减 押金 押金
@@ -74,7 +74,7 @@ Partial Public Module UserCode
         kc_dr("可用数量") = Val(kc_dr("可用数量")) + Val(_num)
         kc_dr("归还数量") = Val(kc_dr("归还数量")) + Val(_num)
         kc_dr("未还数量") = Val(kc_dr("未还数量")) - Val(_num)
-        kc_dr("产品押金") = Val(kc_dr("产品押金")) - Val(price)
+        kc_dr("产品押金") = Val(kc_dr("产品押金")) - Val(refund)
         '还货记录 信息 行
         Dim dr As DataRow = GlobalProperties.DataTables("还货记录").AddNew(1)
         dr("借货日期") = GlobalProperties.Tables("借货记录").Current("借货日期")
@@ -84,7 +84,7 @@ Partial Public Module UserCode
         dr("借货单价") = GlobalProperties.Tables("借货记录").Current("借货单价")
         dr("折扣") = GlobalProperties.Tables("借货记录").Current("折扣")
         dr("归还数量") = e.Form.Controls("归还数量").Value
-        dr("返还押金") = price
+        dr("返还押金") = refund
         dr("还货日期") = e.Form.Controls("DateTimePicker1").Value
         dr("业主姓名") = GlobalProperties.Tables("借货记录").Current("业主姓名")
         dr("借货ID") = GlobalProperties.Tables("借货记录").Current("id")
@@ -97,7 +97,7 @@ Partial Public Module UserCode
         ' _num was read before the field was cleared, so the message still shows the returned
         ' count.
         e.Form.Controls("数量").Text = "还货数量: " & _num
-        e.Form.Controls("小计").Text = "退款金额:" & price & " 元"
+        e.Form.Controls("小计").Text = "退款金额:" & refund & " 元"
 
         Dim tbl As Table = GlobalProperties.Tables("借货记录")
         tbl.StopRedraw()    '停止重绘
@@ -123,29 +123,29 @@ Partial Public Module UserCode
 	'控件的TextChanged事件 (在 首次加载控件时 有啊啊提示 )
     Public Sub TextChanged_429e6d33(ByVal e As ControlEventArgs)  '不清除自己赋值给文本框的地址 影响查询
 
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("")
+        Dim PictureBox16 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16") '获取控件
+        PictureBox16.Image = GlobalProperties.GetImage("")
         e.Form.Controls("信息提示").Text = ""
     End Sub
 
 	'控件的Enter事件 (鼠标进入时 效果)
     Public Sub Enter_429e6d33(ByVal e As ControlEventArgs)
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox7") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("Images\32 (18).png")
+        Dim PictureBox7 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox7") '获取控件
+        PictureBox7.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
 
 	'控件的Leave事件 (离开时 效果)
     Public Sub Leave_429e6d33(ByVal e As ControlEventArgs)
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox7") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("Images\b (23).png")
+        Dim PictureBox7 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox7") '获取控件
+        PictureBox7.Image = GlobalProperties.GetImage("Images\b (23).png")
     End Sub
 
 	'控件的Click事件 (新增借货 单 信息 数量 小计 清空)
     Public Sub Click_4ab97bb9(ByVal e As ControlEventArgs)
-        Dim d1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1") '获取控件
-        d1.Value = DateTime.Today.AddYears(3) '设置初始值 3年后日期
-        Dim rd1 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton2") '选择单选框
-        rd1.Checked = True
+        Dim DateTimePicker1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1") '获取控件
+        DateTimePicker1.Value = DateTime.Today.AddYears(3) '设置初始值 3年后日期
+        Dim RadioButton2 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton2") '选择单选框
+        RadioButton2.Checked = True
         '开始 清空 数据 文本
         e.Form.Controls("TextBox1").Value = ""
         e.Form.Controls("Button1").Visible = True
@@ -168,8 +168,8 @@ Partial Public Module UserCode
         e.Form.Controls("DateTimePicker1").Enabled = True  '时间开关 启用
 
         '清除 信息 提醒
-        Dim PictureBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16") '获取控件
-        PictureBox1.Image = GlobalProperties.GetImage("")
+        Dim PictureBox16 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16") '获取控件
+        PictureBox16.Image = GlobalProperties.GetImage("")
         e.Form.Controls("信息提示").Text = ""
     End Sub
 

@@ -38,23 +38,23 @@ Partial Public Module UserCode
             e.Form.Controls("收到现金").value = ""
             e.Form.Controls("收到现金").Enabled = False
         ElseIf e.sender.Text.Length >= 4 Then
-            Dim jgbh As String
-            jgbh = e.sender.Text
+            Dim productCode As String
+            productCode = e.sender.Text
             ' Single quotes are doubled so a code containing one stays inside the quoted filter
             ' literal, e.g. A'B becomes A''B.
-            Dim jgbhFilter As String = jgbh.Replace("'", "''")
-            Dim hwview As Foxtable.DataRow
-            Dim kcview As Foxtable.DataRow
+            Dim codeFilter As String = productCode.Replace("'", "''")
+            Dim stockInRow As Foxtable.DataRow
+            Dim stockRow As Foxtable.DataRow
             '查询入库记录库
-            Dim datatable As Foxtable.DataTable = GlobalProperties.DataTables.Item("入库记录")
+            Dim stockInTable As Foxtable.DataTable = GlobalProperties.DataTables.Item("入库记录")
             ' LoadFilter limits the load to rows with this code, so Find only searches the rows
             ' for this product.
-            datatable.LoadFilter = " [产品编号] = '" + jgbhFilter + "'"
-            datatable.Load(True)
+            stockInTable.LoadFilter = " [产品编号] = '" + codeFilter + "'"
+            stockInTable.Load(True)
             ' Index 0 takes the first match. If several inbound rows share the code, that row
             ' supplies the name, prices and frozen flag.
-            hwview = datatable.Find("[产品编号] = '" + jgbhFilter + "' ", "", 0)
-            If hwview Is Nothing Then
+            stockInRow = stockInTable.Find("[产品编号] = '" + codeFilter + "' ", "", 0)
+            If stockInRow Is Nothing Then
                 e.Form.Controls("提示").Text = ""
                 e.Form.Controls("PictureBox22").Visible = False
                 e.Form.Controls("PictureBox20").Visible = True
@@ -80,12 +80,12 @@ Partial Public Module UserCode
                 e.Form.Controls("收到现金").Enabled = False
             Else
                 '查询仓库报表
-                Dim kcdatatable As Foxtable.DataTable = GlobalProperties.DataTables.Item("库存统计")
-                kcdatatable.LoadFilter = " [产品编号] = '" + jgbhFilter + "'"
-                kcdatatable.Load(True)
-                kcview = kcdatatable.Find("[产品编号] = '" + jgbhFilter + "' ", "", 0)
+                Dim stockTable As Foxtable.DataTable = GlobalProperties.DataTables.Item("库存统计")
+                stockTable.LoadFilter = " [产品编号] = '" + codeFilter + "'"
+                stockTable.Load(True)
+                stockRow = stockTable.Find("[产品编号] = '" + codeFilter + "' ", "", 0)
                 '这里查询仓库
-                If kcview.Item("可用数量") = 0 Then
+                If stockRow.Item("可用数量") = 0 Then
                     e.Form.Controls("提示").Text = ""
                     e.Form.Controls("PictureBox22").Visible = False
                     e.Form.Controls("PictureBox20").Visible = True
@@ -95,8 +95,8 @@ Partial Public Module UserCode
 
                     ' Name, category and available stock are still shown so the clerk can see
                     ' which product is blocked. Prices stay 未知.
-                    e.Form.Controls("产品类别").Text = hwview.Item("产品类别")
-                    e.Form.Controls("产品名称").Text = hwview.Item("产品名称")
+                    e.Form.Controls("产品类别").Text = stockInRow.Item("产品类别")
+                    e.Form.Controls("产品名称").Text = stockInRow.Item("产品名称")
                     e.Form.Controls("RP使用").Text = "未知"
                     e.Form.Controls("来源").Text = "未知"
                     e.Form.Controls("销售单价").Text = "未知"
@@ -107,11 +107,11 @@ Partial Public Module UserCode
 
                     e.Form.Controls("促销单价").Text = "未知"
                     e.Form.Controls("出售数量").Text = "未知"
-                    e.Form.Controls("库存数量").Text = kcview.Item("可用数量")
+                    e.Form.Controls("库存数量").Text = stockRow.Item("可用数量")
                     e.Form.Controls("数量").value = ""
                     e.Form.Controls("收到现金").value = ""
                     e.Form.Controls("收到现金").Enabled = False
-                ElseIf hwview.Item("冻结下架") = True Then
+                ElseIf stockInRow.Item("冻结下架") = True Then
                     e.Form.Controls("提示").Text = ""
                     e.Form.Controls("PictureBox22").Visible = False
                     e.Form.Controls("PictureBox20").Visible = True
@@ -119,8 +119,8 @@ Partial Public Module UserCode
                     e.Form.Controls("产品提示").Text = ""
                     e.Form.Controls("数量").Enabled = False
 
-                    e.Form.Controls("产品类别").Text = hwview.Item("产品类别")
-                    e.Form.Controls("产品名称").Text = hwview.Item("产品名称")
+                    e.Form.Controls("产品类别").Text = stockInRow.Item("产品类别")
+                    e.Form.Controls("产品名称").Text = stockInRow.Item("产品名称")
                     e.Form.Controls("RP使用").Text = "未知"
                     e.Form.Controls("来源").Text = "未知"
                     e.Form.Controls("销售单价").Text = "未知"
@@ -131,7 +131,7 @@ Partial Public Module UserCode
 
                     e.Form.Controls("促销单价").Text = "未知"
                     e.Form.Controls("出售数量").Text = "未知"
-                    e.Form.Controls("库存数量").Text = kcview.Item("可用数量")
+                    e.Form.Controls("库存数量").Text = stockRow.Item("可用数量")
                     e.Form.Controls("数量").value = ""
                     e.Form.Controls("收到现金").value = ""
                     e.Form.Controls("收到现金").Enabled = False
@@ -141,36 +141,36 @@ Partial Public Module UserCode
                     e.Form.Controls("数量").Enabled = True
                     Dim pic As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox2")
                     pic.Image = GlobalProperties.GetImage("Images\b (21).png")
-                    Dim cx As String
+                    Dim promotionNote As String
                     ' The promotion flag is read from the stock summary row, but the promotion
                     ' price shown comes from the inbound row.
-                    If kcview.Item("促销") = True Then
-                        cx = "( 促销商品 )"
+                    If stockRow.Item("促销") = True Then
+                        promotionNote = "( 促销商品 )"
                         e.Form.Controls("PictureBox22").Visible = True
                     Else
-                        cx = ""
+                        promotionNote = ""
                         e.Form.Controls("PictureBox22").Visible = False
                     End If
 
-                    e.Form.Controls("产品名称").Text = hwview.Item("产品名称")
-                    e.Form.Controls("RP使用").Text = hwview.Item("RP使用")
-                    e.Form.Controls("来源").Text = hwview.Item("来源")
-                    e.Form.Controls("产品类别").Text = hwview.Item("产品类别")
+                    e.Form.Controls("产品名称").Text = stockInRow.Item("产品名称")
+                    e.Form.Controls("RP使用").Text = stockInRow.Item("RP使用")
+                    e.Form.Controls("来源").Text = stockInRow.Item("来源")
+                    e.Form.Controls("产品类别").Text = stockInRow.Item("产品类别")
                     e.Form.Controls("促销单价").Text = "未知"
                     e.Form.Controls("出售数量").Text = "未知"
-                    e.Form.Controls("库存数量").Text = kcview.Item("可用数量")
+                    e.Form.Controls("库存数量").Text = stockRow.Item("可用数量")
                     ' Prices get a " 元" suffix, so a price of 25 is shown as "25 元".
-                    e.Form.Controls("销售单价").Text = (hwview.Item("销售单价")) & " 元"
+                    e.Form.Controls("销售单价").Text = (stockInRow.Item("销售单价")) & " 元"
                     e.Form.Controls("折后单价").Text = "未知"
-                    e.Form.Controls("促销单价").Text = (hwview.Item("促销单价")) & " 元"
+                    e.Form.Controls("促销单价").Text = (stockInRow.Item("促销单价")) & " 元"
                     e.Form.Controls("运输补贴").Text = "未知"
-                    e.Form.Controls("净重").Text = hwview.Item("净重")
+                    e.Form.Controls("净重").Text = stockInRow.Item("净重")
 
                     ' For example, 12 available on promotion is shown as "可销售库存: [ 12 ]( 促销商品 )".
-                    e.Form.Controls("提示").Text = "可销售库存: [ " & (kcview.Item("可用数量")) & " ]" & cx
+                    e.Form.Controls("提示").Text = "可销售库存: [ " & (stockRow.Item("可用数量")) & " ]" & promotionNote
                     e.Form.Controls("PictureBox20").Visible = False
                     e.Form.Controls("错误提示").Text = ""
-                    e.Form.Controls("产品提示").Text = ("☆ " & hwview.Item("产品名称")) & " ☆"
+                    e.Form.Controls("产品提示").Text = ("☆ " & stockInRow.Item("产品名称")) & " ☆"
 
                     e.Form.Controls("数量").value = ""
                     e.Form.Controls("收到现金").value = ""

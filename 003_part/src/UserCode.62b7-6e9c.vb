@@ -9,16 +9,16 @@ Imports Foxtable
 Partial Public Module UserCode
 
     Public Sub TextChanged_62b79c37(ByVal e As Foxtable.ControlEventArgs)
-        Dim ChanPinLeiBie As String
-        Dim ChanPinLeiBieDatarow As Foxtable.DataRow
+        Dim Category As String
+        Dim CategoryRow As Foxtable.DataRow
 
-        Dim LSXiaoShouDanJia As String
-        Dim CChanPinXiaoShouDanJia As String
+        Dim RetailPrice As String
+        Dim PromotionPrice As String
 
         Dim TotalMoney As String
-        Dim DeDanDiZhe As String
-        Dim Saved As String
-        Dim BuTie As String
+        Dim Discount As String
+        Dim DiscountedPrice As String
+        Dim ShippingSubsidy As String
 
 
         ' An empty buyer type clears the price fields and skips every lookup.
@@ -33,27 +33,27 @@ Partial Public Module UserCode
 
         ' The current stock row's category must match a row in the category table, because its
         ' discount is read below.
-        ChanPinLeiBie = GlobalProperties.Tables("入库记录").Current("产品类别")
-        ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(ChanPinLeiBie, "'", "''") & "' ", "", 0)
+        Category = GlobalProperties.Tables("入库记录").Current("产品类别")
+        CategoryRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(Category, "'", "''") & "' ", "", 0)
 
-        LSXiaoShouDanJia = GlobalProperties.Tables("入库记录").Current("销售单价")
-        CChanPinXiaoShouDanJia = GlobalProperties.Tables("入库记录").Current("促销单价")
+        RetailPrice = GlobalProperties.Tables("入库记录").Current("销售单价")
+        PromotionPrice = GlobalProperties.Tables("入库记录").Current("促销单价")
 
-        DeDanDiZhe = ChanPinLeiBieDatarow("折扣")
+        Discount = CategoryRow("折扣")
 
         If GlobalProperties.Tables("入库记录").Current("促销") = True Then
             ' Promotional total is the promotional price times quantity plus 10%, e.g. price 20,
             ' quantity 3 gives 20 × 3 × 1.1 = 66.
-            TotalMoney = Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia) * 1.1
-            Saved = Val(CChanPinXiaoShouDanJia)
-            ' The allowance is that extra 10%: 66 − 20 × 3 = 6.
-            BuTie = Val(TotalMoney) - Val(e.Form.Controls("出售数量").Text) * Val(CChanPinXiaoShouDanJia)
+            TotalMoney = Val(e.Form.Controls("出售数量").Text) * Val(PromotionPrice) * 1.1
+            DiscountedPrice = Val(PromotionPrice)
+            ' The shipping subsidy is that extra 10%: 66 − 20 × 3 = 6.
+            ShippingSubsidy = Val(TotalMoney) - Val(e.Form.Controls("出售数量").Text) * Val(PromotionPrice)
         Else
             ' The category discount is a multiplier, e.g. price 50, quantity 2, discount 0.8 gives
-            ' 80, and Saved becomes the unit price 40.
-            TotalMoney = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe)
-            Saved = Val(LSXiaoShouDanJia) * Val(DeDanDiZhe)
-            BuTie = "0"
+            ' 80, and DiscountedPrice becomes the unit price 40.
+            TotalMoney = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) * Val(Discount)
+            DiscountedPrice = Val(RetailPrice) * Val(Discount)
+            ShippingSubsidy = "0"
         End If
 
 
@@ -61,12 +61,12 @@ Partial Public Module UserCode
         ' promotional flag or the category discount decides that price.
         If e.Sender.Text = "零售" Then
 
-            e.Form.Controls("折后单价").Text = LSXiaoShouDanJia & " 元"
-            e.Form.Controls("总金额").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) & " 元"
+            e.Form.Controls("折后单价").Text = RetailPrice & " 元"
+            e.Form.Controls("总金额").Text = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) & " 元"
             e.Form.Controls("已优惠").Text = "0 元"
             e.Form.Controls("促销单价").Text = "不享受"
             e.Form.Controls("运输补贴").Text = "0 元"
-            e.Form.Controls("收到现金").value = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text)
+            e.Form.Controls("收到现金").value = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text)
             e.Form.Controls("错误提示").Text = "应收金额: " & e.Form.Controls("总金额").Text
             e.Form.Controls("产品提示").Text = ""
             e.Form.Controls("提示").Text = ""
@@ -74,25 +74,25 @@ Partial Public Module UserCode
 
         ElseIf e.Sender.Text = "VIP会员" Then
 
-            e.Form.Controls("折后单价").Text = Val(LSXiaoShouDanJia) * Val(DeDanDiZhe) & " 元"
+            e.Form.Controls("折后单价").Text = Val(RetailPrice) * Val(Discount) & " 元"
             e.Form.Controls("促销单价").Text = "不享受"
             e.Form.Controls("运输补贴").Text = "0 元"
-            e.Form.Controls("总金额").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe) & " 元"
-            e.Form.Controls("收到现金").value = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe)
-            e.Form.Controls("已优惠").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) - Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) * Val(DeDanDiZhe) & " 元"
+            e.Form.Controls("总金额").Text = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) * Val(Discount) & " 元"
+            e.Form.Controls("收到现金").value = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) * Val(Discount)
+            e.Form.Controls("已优惠").Text = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) - Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) * Val(Discount) & " 元"
             e.Form.Controls("错误提示").Text = "应收金额: " & e.Form.Controls("总金额").Text
             e.Form.Controls("产品提示").Text = ""
             e.Form.Controls("提示").Text = ""
             e.Form.Controls("PictureBox20").Visible = False
         Else
-            e.Form.Controls("折后单价").Text = Saved & " 元"
+            e.Form.Controls("折后单价").Text = DiscountedPrice & " 元"
             e.Form.Controls("总金额").Text = TotalMoney & " 元"
             e.Form.Controls("收到现金").value = TotalMoney
 
             ' The saving is the retail total minus the charged unit price times quantity, e.g. 50
             ' × 2 − 40 × 2 = 20.
-            e.Form.Controls("已优惠").Text = Val(LSXiaoShouDanJia) * Val(e.Form.Controls("出售数量").Text) - Val(Saved) * Val(e.Form.Controls("出售数量").Text) & " 元"
-            e.Form.Controls("运输补贴").Text = BuTie & " 元"
+            e.Form.Controls("已优惠").Text = Val(RetailPrice) * Val(e.Form.Controls("出售数量").Text) - Val(DiscountedPrice) * Val(e.Form.Controls("出售数量").Text) & " 元"
+            e.Form.Controls("运输补贴").Text = ShippingSubsidy & " 元"
 
 
             e.Form.Controls("促销单价").Text = GlobalProperties.Tables("入库记录").Current("促销单价") & " 元"
@@ -106,12 +106,12 @@ Partial Public Module UserCode
 
     End Sub
     Public Sub Enter_62b79c37(ByVal e As Foxtable.ControlEventArgs)
-        Dim LBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox6")
-        LBox1.Image = GlobalProperties.GetImage("Images\32 (18).png")
+        Dim PictureBox6 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox6")
+        PictureBox6.Image = GlobalProperties.GetImage("Images\32 (18).png")
     End Sub
     Public Sub Leave_62b79c37(ByVal e As Foxtable.ControlEventArgs)
-        Dim LBox1 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox6")
-        LBox1.Image = GlobalProperties.GetImage("Images\b (21).png")
+        Dim PictureBox6 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox6")
+        PictureBox6.Image = GlobalProperties.GetImage("Images\b (21).png")
     End Sub
     Public Sub Click_650e7bf7(ByVal e As Foxtable.ControlEventArgs)
         With GlobalProperties.Tables("借货记录")
@@ -144,7 +144,7 @@ Partial Public Module UserCode
         End If        
     End Sub
     Public Sub AfterSelectNode_68105a9e(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim ChanPinLeiBieDatarow As Foxtable.DataRow
+        Dim CategoryRow As Foxtable.DataRow
         Dim g As Foxtable.SubtotalGroup
         Dim ss As String = e.Node.FullPath()
         Dim str() As String = ss.Split("\"c)
@@ -157,9 +157,9 @@ Partial Public Module UserCode
 
         End Select
         e.Form.Controls("类别信息").Text = e.Node.Text
-        ChanPinLeiBieDatarow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(e.Node.Text, "'", "''") & "' ", "", 0)
+        CategoryRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & Replace(e.Node.Text, "'", "''") & "' ", "", 0)
         ' A discount of 0.8 is shown as 80.
-        e.Form.Controls("折扣信息").Text = Val(ChanPinLeiBieDatarow("折扣")) * 100 & " 折"
+        e.Form.Controls("折扣信息").Text = Val(CategoryRow("折扣")) * 100 & " 折"
         e.Form.Controls("Label4").Text = "*************** [ 添加产品类别 ] ***************"
         e.Form.Controls("产品类别").Enabled = True
         e.Form.Controls("产品类别").Value = ""
@@ -199,18 +199,18 @@ Partial Public Module UserCode
         GlobalProperties.DataTables("库存统计").Load ()
         GlobalProperties.DataTables("借货记录").LoadFilter ="[id] Is NULL"
         GlobalProperties.DataTables("借货记录").Load ()
-        Dim SwitchButton As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
-        SwitchButton.Value = DateTime.Today
+        Dim DateTimePicker1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
+        DateTimePicker1.Value = DateTime.Today
     End Sub
     Public Sub Click_6e9c8c5c(ByVal e As Foxtable.ControlEventArgs)
-        Dim ShuLiang As Integer
+        Dim LentCount As Integer
         If GlobalProperties.Tables("借货记录").Rows.Count = 0 Then
             e.Form.Controls("成功").Text = "借出总数量: 0 ,合计: 0 元"
         Else
             ' The sums cover the loaded data table, not only the rows the table's filter shows.
-            ShuLiang = GlobalProperties.DataTables("借货记录").Compute("Sum(借出数量)")
+            LentCount = GlobalProperties.DataTables("借货记录").Compute("Sum(借出数量)")
             e.Form.Controls("成功").Text = "合计: " & GlobalProperties.DataTables("借货记录").Compute("Sum(小计)") & " 元"
-            MessageBox.Show("借出总数量【 " & ShuLiang & " 】,总金额:【 " & GlobalProperties.DataTables("借货记录").Compute("Sum(小计)") & " 】元", "借货合计信息提示")
+            MessageBox.Show("借出总数量【 " & LentCount & " 】,总金额:【 " & GlobalProperties.DataTables("借货记录").Compute("Sum(小计)") & " 】元", "借货合计信息提示")
         End If
     End Sub
 

@@ -112,11 +112,11 @@ Partial Public Module UserCode
     '鼠标左键单击时发生
     Public Sub Click_8f7ca08c(ByVal e As Foxtable.ControlEventArgs)
         e.Form.Controls("统计类型").Text = "☆☆☆[ 统计类型-<快过期商品统计> ]☆☆☆"
-        Dim a As System.DateTime = Date.Today
-        Dim b As System.DateTime = a.AddDays(+90)
+        Dim CurrentDate As System.DateTime = Date.Today
+        Dim ExpiryLimit As System.DateTime = CurrentDate.AddDays(+90)
         ' The window is 90 days from today with no lower bound, so stock that has already expired
         ' is counted along with stock expiring soon.
-        GlobalProperties.DataTables("库存统计").LoadFilter = " [有效期至] <= #" & b & "# "
+        GlobalProperties.DataTables("库存统计").LoadFilter = " [有效期至] <= #" & ExpiryLimit & "# "
         GlobalProperties.DataTables("库存统计").Load(True)
         GlobalProperties.Tables("库存统计").SetColVisibleWidth("产品编号|80|产品类别|70|产品名称|150|促销|50|零售单价|60|促销单价|60|入库数量|60|销售数量|60|剩余数量|60|可用数量|60|有效期至|82")
         '产品类别

@@ -10,30 +10,30 @@ Partial Public Module UserCode
 
 
 
-        Dim eMeno As String = e.Form.Controls("编号").value
-        Dim xx As String = e.Form.Controls("ComboBox1").value
+        Dim searchText As String = e.Form.Controls("编号").value
+        Dim searchField As String = e.Form.Controls("ComboBox1").value
         ' An empty search box resets every product field to "未知" before warning, so old results
         ' are not shown.
-        If xx = "产品编号" AndAlso eMeno = "" Then
+        If searchField = "产品编号" AndAlso searchText = "" Then
             e.Form.Controls("产品编号").Text = "未知"
             e.Form.Controls("产品名称").Text = "未知"
             e.Form.Controls("产品类别").Text = "未知"
             e.Form.Controls("库存").Text = "未知"
             MessageBox.Show("请输入产品编号,不能留空!", "警告", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
-        ElseIf xx = "产品名称" AndAlso eMeno = "" Then
+        ElseIf searchField = "产品名称" AndAlso searchText = "" Then
             e.Form.Controls("产品编号").Text = "未知"
             e.Form.Controls("产品名称").Text = "未知"
             e.Form.Controls("产品类别").Text = "未知"
             e.Form.Controls("库存").Text = "未知"
             MessageBox.Show("请输入产品名称,不能留空!", "警告", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
-        ElseIf xx = "产品编号" AndAlso eMeno <> "" Then
+        ElseIf searchField = "产品编号" AndAlso searchText <> "" Then
             '首先载入数据表
-            GlobalProperties.DataTables("库存统计").LoadFilter = " [产品编号] = '" & Replace(eMeno, "'", "''") & "'"
+            GlobalProperties.DataTables("库存统计").LoadFilter = " [产品编号] = '" & Replace(searchText, "'", "''") & "'"
             GlobalProperties.DataTables("库存统计").Load(True)
             GlobalProperties.Tables("库存统计").Filter = ""
-            Dim dr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & Replace(eMeno, "'", "''") & "' ", "", 0)
+            Dim dr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & Replace(searchText, "'", "''") & "' ", "", 0)
             ' No matching row leaves the product fields showing their earlier values.
             If dr Is Nothing Then
                 MessageBox.Show("暂未查询到该产品编号所对应的产品,请检查是否输错!", "温馨提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -43,12 +43,12 @@ Partial Public Module UserCode
             e.Form.Controls("产品名称").Text = dr("产品名称")
             e.Form.Controls("产品类别").Text = dr("产品类别")
             e.Form.Controls("库存").Text = dr("可用数量")
-        ElseIf xx = "产品名称" AndAlso eMeno <> "" Then
+        ElseIf searchField = "产品名称" AndAlso searchText <> "" Then
             '首先载入数据表
-            GlobalProperties.DataTables("库存统计").LoadFilter = " [产品名称] = '" & Replace(eMeno, "'", "''") & "'"
+            GlobalProperties.DataTables("库存统计").LoadFilter = " [产品名称] = '" & Replace(searchText, "'", "''") & "'"
             GlobalProperties.DataTables("库存统计").Load(True)
             GlobalProperties.Tables("库存统计").Filter = ""
-            Dim ddr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品名称] = '" & Replace(eMeno, "'", "''") & "' ", "", 0)
+            Dim ddr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品名称] = '" & Replace(searchText, "'", "''") & "' ", "", 0)
             If ddr Is Nothing Then
                 MessageBox.Show("系统中没有对应的产品名称,请检查是否输错!", "温馨提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
@@ -65,34 +65,34 @@ Partial Public Module UserCode
 
 
 
-        Dim eNo As String = e.Form.Controls("数量").Value
-        Dim eRewriteno As String = e.Form.Controls("销售").Text
-        eRewriteno = eRewriteno.Trim(" ", "元")
-        Dim eDiscount As String = e.Form.Controls("TextBox2").Text
-        Dim eNonotaxed As String = e.Form.Controls("Label6").Text
+        Dim quantity As String = e.Form.Controls("数量").Value
+        Dim unitPrice As String = e.Form.Controls("销售").Text
+        unitPrice = unitPrice.Trim(" ", "元")
+        Dim owner As String = e.Form.Controls("TextBox2").Text
+        Dim productCode As String = e.Form.Controls("Label6").Text
 
 
-        Dim eTod As String = e.Form.Controls("成功").Text
+        Dim subtotal As String = e.Form.Controls("成功").Text
         ' Trim strips any of these characters from both ends in any order, so "小计: 120 元" becomes
         ' "120".
-        eTod = eTod.Trim("小", "计", ":", " ", "元")
+        subtotal = subtotal.Trim("小", "计", ":", " ", "元")
         '获取属性放到变量中
-        Dim eDiscount1 As String = e.Form.Controls("折扣率").Text
+        Dim discount As String = e.Form.Controls("折扣率").Text
         ' This turns text such as "9 折" into "9", which is stored as the discount.
-        eDiscount1 = eDiscount1.Trim(" ", "折")
+        discount = discount.Trim(" ", "折")
         ' With an empty quantity the handler stops before any row is added, so nothing is saved.
-        If eNo = "" Then
+        If quantity = "" Then
             MessageBox.Show("请输入借出数量!", "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
         e.Form.Controls("TextBox2").Enabled = False
 
         '获取生效日期和到期日期
-        Dim eNow As Date = Date.Today()
+        Dim startDate As Date = Date.Today()
         ' The due date counts three months from today, not from the lending date picked in
         ' DateTimePicker1. AddMonths clamps to the month's end, so a start on the 30th can give
         ' the 28th or 29th when the due month is February.
-        Dim eEnd As Date = eNow.AddMonths(3)
+        Dim dueDate As Date = startDate.AddMonths(3)
 
         '新增一行
         Dim dr As DataRow = GlobalProperties.DataTables("借货记录").AddNew(1)
@@ -101,50 +101,50 @@ Partial Public Module UserCode
         dr("产品编号") = e.Form.Controls("Label6").Text
         dr("产品名称") = e.Form.Controls("Label4").Text
         dr("产品类别") = e.Form.Controls("Label14").Text
-        dr("借货单价") = eRewriteno
-        dr("折扣") = eDiscount1
-        dr("借出数量") = eNo
-        dr("未还数量") = eNo
+        dr("借货单价") = unitPrice
+        dr("折扣") = discount
+        dr("借出数量") = quantity
+        dr("未还数量") = quantity
         dr("归还数量") = 0
         dr("借货日期") = e.Form.Controls("DateTimePicker1").Value
-        dr("到期日期") = eEnd
-        dr("小计") = eTod
+        dr("到期日期") = dueDate
+        dr("小计") = subtotal
 
-        GlobalProperties.DataTables("借货统计").LoadFilter = " [业主姓名] = '" & Replace(eDiscount, "'", "''") & "'"
+        GlobalProperties.DataTables("借货统计").LoadFilter = " [业主姓名] = '" & Replace(owner, "'", "''") & "'"
         GlobalProperties.DataTables("借货统计").Load(True)
-        Dim bb As DataRow = GlobalProperties.DataTables("借货统计").Find("[业主姓名] = '" & Replace(eDiscount, "'", "''") & "' ", "", 0)
+        Dim ownerRow As DataRow = GlobalProperties.DataTables("借货统计").Find("[业主姓名] = '" & Replace(owner, "'", "''") & "' ", "", 0)
 
-        If Not bb Is Nothing Then '查找到了
+        If Not ownerRow Is Nothing Then '查找到了
             ' The owner already has a totals row, so the quantities and deposit are added on top
             ' of it and the record is marked as not finished.
-            bb("借出数量") = Val(bb("借出数量")) + Val(eNo)
-            bb("未还数量") = Val(bb("未还数量")) + Val(eNo)
-            bb("押金") = Val(bb("押金")) + Val(eTod)
-            bb("完成状态") = False
+            ownerRow("借出数量") = Val(ownerRow("借出数量")) + Val(quantity)
+            ownerRow("未还数量") = Val(ownerRow("未还数量")) + Val(quantity)
+            ownerRow("押金") = Val(ownerRow("押金")) + Val(subtotal)
+            ownerRow("完成状态") = False
         Else '没有查找到
             ' This is the owner's first loan, so a totals row is started with nothing returned and
             ' no deposit refunded.
-            Dim cc As DataRow = GlobalProperties.DataTables("借货统计").AddNew(1)
-            cc("业主姓名") = eDiscount
-            cc("借货日期") = e.Form.Controls("DateTimePicker1").Value
-            cc("借出数量") = eNo
-            cc("未还数量") = eNo
-            cc("押金") = eTod
-            cc("归还数量") = 0
-            cc("返还押金") = 0
+            Dim newOwnerRow As DataRow = GlobalProperties.DataTables("借货统计").AddNew(1)
+            newOwnerRow("业主姓名") = owner
+            newOwnerRow("借货日期") = e.Form.Controls("DateTimePicker1").Value
+            newOwnerRow("借出数量") = quantity
+            newOwnerRow("未还数量") = quantity
+            newOwnerRow("押金") = subtotal
+            newOwnerRow("归还数量") = 0
+            newOwnerRow("返还押金") = 0
         End If
         ' This finds the stock row only among rows already loaded in 库存统计, which is not reloaded
         ' here. The product from Label6 must have been loaded earlier, for example by the query
         ' button.
-        Dim drr As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & Replace(eNonotaxed, "'", "''") & "' ", "", 0)
+        Dim stockRow As DataRow = GlobalProperties.DataTables("库存统计").Find("[产品编号] = '" & Replace(productCode, "'", "''") & "' ", "", 0)
         ' Lent and outstanding counts rise by the quantity while available and remaining counts
         ' fall by it. For example, lending 3 against 50 available leaves 47. Val turns non-numeric
         ' text into 0.
-        drr("借出数量") = Val(drr("借出数量")) + Val(eNo)
-        drr("可用数量") = Val(drr("可用数量")) - Val(eNo)
-        drr("剩余数量") = Val(drr("剩余数量")) - Val(eNo)
-        drr("未还数量") = Val(drr("未还数量")) + Val(eNo)
-        drr("产品押金") = Val(drr("产品押金")) + Val(eTod)
+        stockRow("借出数量") = Val(stockRow("借出数量")) + Val(quantity)
+        stockRow("可用数量") = Val(stockRow("可用数量")) - Val(quantity)
+        stockRow("剩余数量") = Val(stockRow("剩余数量")) - Val(quantity)
+        stockRow("未还数量") = Val(stockRow("未还数量")) + Val(quantity)
+        stockRow("产品押金") = Val(stockRow("产品押金")) + Val(subtotal)
         ' One save writes the loan row, the owner totals and the stock row together.
         GlobalProperties.DataTables.Save()
         ' Clearing and disabling the quantity box makes a second click stop at the empty-quantity

@@ -243,8 +243,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub TextChanged_ca97607b(ByVal e As Foxtable.ControlEventArgs)
-        Dim PictureBox11 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
-        PictureBox11.Image = GlobalProperties.GetImage("")
+        Dim PictureBox16 As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
+        PictureBox16.Image = GlobalProperties.GetImage("")
         e.Form.Controls("信息提示").Text = ""
     End Sub
 

@@ -19,7 +19,7 @@ Partial Public Module UserCode
         Dim PromotionPrice As String
         Dim Source As String
         Dim NetWeight As String
-        Dim WeightType As String
+        Dim RPType As String
         Dim EndDate As String
 
 
@@ -27,7 +27,7 @@ Partial Public Module UserCode
         ProductName = e.Form.Controls("TextBox2").Value
         Source = e.Form.Controls("TextBox3").Value
         NetWeight = e.Form.Controls("TextBox4").Value
-        WeightType = e.Form.Controls("TextBox5").Value
+        RPType = e.Form.Controls("TextBox5").Value
         ProductType = e.Form.Controls("ComboBox1").Value
         ProductPrice = e.Form.Controls("TextBox6").Value
 
@@ -38,7 +38,7 @@ Partial Public Module UserCode
         UserName = UserName.Trim(New Char() {"登"c, "录"c, "账"c, "号"c, "["c, "]"c, ":"c, " "c})
 
 
-        Dim Ctl As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
+        Dim DateTimePicker1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
         Dim StartDay As Date = Date.Today
         Dim EndDay As Date = StartDay.AddYears(3)
         Dim RadioButton1 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton1")
@@ -76,7 +76,7 @@ Partial Public Module UserCode
             Return
         End If
 
-        If WeightType = "" Then
+        If RPType = "" Then
             Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "请输入产品RP类别,不能为空!"
@@ -109,7 +109,7 @@ Partial Public Module UserCode
             e.Form.Controls("信息提示").Text = "请选择有效日期,不能为空!"
             Return
 
-        ElseIf StartDay >= Ctl.Value Then
+        ElseIf StartDay >= DateTimePicker1.Value Then
             Dim Picturebox As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox16")
             Picturebox.Image = GlobalProperties.GetImage("Images\32 (48).png")
             e.Form.Controls("信息提示").Text = "有效日期必须大于当天日期!!"
@@ -143,7 +143,7 @@ Partial Public Module UserCode
             ' Val reads the leading number and gives 0 for text without one. For example, quantity
             ' "5" at price "12.5" gives 62.5.
             NewInRecord("总金额") = Val(e.Form.Controls("数量").Value) * Val(ProductPrice)
-            NewInRecord("RP使用") = WeightType
+            NewInRecord("RP使用") = RPType
             NewInRecord("来源") = Source
             NewInRecord("净重") = NetWeight
             NewInRecord("到期日期") = EndDate
@@ -182,7 +182,7 @@ Partial Public Module UserCode
 
             ' Resets the form for the next entry, with the expiry date defaulting to three years
             ' ahead.
-            Ctl.Value = EndDay
+            DateTimePicker1.Value = EndDay
             RadioButton2.Checked = True
             e.Form.Controls("TextBox1").Value = ""
             e.Form.Controls("TextBox2").Value = ""
@@ -221,7 +221,7 @@ Partial Public Module UserCode
             ' Each batch adds its own price times quantity to the stored total. For example, 100 +
             ' 12.5 × 4 = 150, so earlier batches keep the price they came in at.
             NewInRecord("总金额") = (Val(ProductPrice) * Val(e.Form.Controls("数量").Value)) + Val(NewInRecord("总金额"))
-            NewInRecord("RP使用") = WeightType
+            NewInRecord("RP使用") = RPType
             NewInRecord("来源") = Source
             NewInRecord("净重") = NetWeight
             NewInRecord("到期日期") = EndDate
@@ -253,7 +253,7 @@ Partial Public Module UserCode
 
             GlobalProperties.DataTables.Save()
 
-            Ctl.Value = EndDay
+            DateTimePicker1.Value = EndDay
             RadioButton2.Checked = True
             e.Form.Controls("TextBox1").Value = ""
             ' Returns the form to its new-product state. Here only TextBox1 is cleared; the other
@@ -280,10 +280,10 @@ Partial Public Module UserCode
 
     '==============================================================================================================================
     Public Sub Click_da13c8a8(ByVal e As Foxtable.ControlEventArgs)
-        Dim BarcodeState As String
-        BarcodeState = e.Form.Controls("产品类别").Value
+        Dim CategoryName As String
+        CategoryName = e.Form.Controls("产品类别").Value
 
-        If BarcodeState = "" Then
+        If CategoryName = "" Then
             MessageBox.Show("请输入类别名称,不能留空!", "警告", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             ' Each rejection sets e.Cancel and returns before anything is written.
             e.Cancel = True
@@ -301,15 +301,15 @@ Partial Public Module UserCode
         End If
 
         ' Category names must be unique. An existing row with the same name stops the insert.
-        Dim Record As DataRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & BarcodeState.Replace("'", "''") & "' ", "", 0)
+        Dim Record As DataRow = GlobalProperties.DataTables("产品类别").Find("[类别名称] = '" & CategoryName.Replace("'", "''") & "' ", "", 0)
         If Record IsNot Nothing Then
-            MessageBox.Show("系统中已存在[ " & BarcodeState & " ]的类别名称,不能重复!", "警告", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show("系统中已存在[ " & CategoryName & " ]的类别名称,不能重复!", "警告", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             e.Cancel = True
             Return
         End If
 
         Dim NewRecord As DataRow = GlobalProperties.DataTables("产品类别").AddNew(1)
-        NewRecord("类别名称") = BarcodeState
+        NewRecord("类别名称") = CategoryName
         NewRecord("折扣") = e.Form.Controls("折扣").Value
         GlobalProperties.DataTables("产品类别").Save()
 

@@ -197,7 +197,7 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_ec2aa9ba(ByVal e As ControlEventArgs) '删除用户的事件
-        Dim dr As DialogResult '声明一个对话框返回值
+        Dim result As DialogResult '声明一个对话框返回值
         Dim pic As Foxtable.WinForm.PictureBox = e.Form.Controls("PictureBox13")
         If GlobalProperties.Tables("账户管理").Rows.Count = 0 Then
             pic.Image = GlobalProperties.GetImage("Images\exclamation.png")
@@ -208,8 +208,8 @@ Partial Public Module UserCode
             e.Form.Controls("提示").Text = "用户[ " & GlobalProperties.Tables("账户管理").Current("用户账号") & " ]正处于登录状态,系统禁止删除!"
             e.Form.Controls("成功").Text = ""
         Else
-            dr = MessageBox.Show("确定要删除[ " & GlobalProperties.Tables("账户管理").Current("用户账号") & " ]用户吗?", "确认提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
-            If dr = DialogResult.OK Then
+            result = MessageBox.Show("确定要删除[ " & GlobalProperties.Tables("账户管理").Current("用户账号") & " ]用户吗?", "确认提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
+            If result = DialogResult.OK Then
                 GlobalProperties.Tables("账户管理").Current.Delete()
                 ' Saving right after Delete writes the removal to the data source before the tree
                 ' is rebuilt from it.

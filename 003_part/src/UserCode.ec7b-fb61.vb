@@ -180,8 +180,8 @@ Partial Public Module UserCode
     End Sub
     Public Sub Click_f652ec9d(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim dr As DialogResult = MessageBox.Show("确定要[ 要将该过期借货记录转换成销售 ]吗?", "确认提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
-        If dr = DialogResult.OK Then
+        Dim result As DialogResult = MessageBox.Show("确定要[ 要将该过期借货记录转换成销售 ]吗?", "确认提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
+        If result = DialogResult.OK Then
             If GlobalProperties.Tables("借货记录").Rows.Count = 0 OrElse GlobalProperties.Tables("借货记录").Current.Item("未还数量") = 0 Then
                 MessageBox.Show("该商品已经转换成当天销售,无需再转换!", "温馨提示")
                 Return

@@ -6,8 +6,8 @@ Partial Public Module UserCode  '不要改变这一行
     Public Sub Validating_fb615de1(ByVal e As Foxtable.ControlEventArgs)
         Dim DateTimePicker1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
         e.Form.Controls("PictureBox17").Visible = False
-        Dim xx1 As Date = Date.Today   '设定初始时间
-        Dim xx2 As Date = xx1.AddYears(3)
+        Dim currentDate As Date = Date.Today   '设定初始时间
+        Dim defaultExpiry As Date = currentDate.AddYears(3)
         Dim b1 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton1")
         Dim b2 As Foxtable.WinForm.RadioButton = e.Form.Controls("RadioButton2")
         ' Codes shorter than four characters skip the lookup and reset the form as if the product
@@ -46,7 +46,7 @@ Partial Public Module UserCode  '不要改变这一行
                 e.Form.Controls("Button1").Visible = True
                 e.Form.Controls("PictureBox3").Visible = False
                 ' An unknown product defaults its expiry to three years from today.
-                DateTimePicker1.Value = xx2
+                DateTimePicker1.Value = defaultExpiry
                 b2.Checked = True
                 e.Form.Controls("TextBox2").Value = ""
                 e.Form.Controls("TextBox3").Value = "未知"
@@ -60,7 +60,7 @@ Partial Public Module UserCode  '不要改变这一行
         Else
             e.Form.Controls("Button1").Visible = True
             e.Form.Controls("PictureBox3").Visible = False
-            DateTimePicker1.Value = xx2
+            DateTimePicker1.Value = defaultExpiry
             b2.Checked = True
             e.Form.Controls("TextBox2").Value = ""
             e.Form.Controls("TextBox3").Value = "未知"

@@ -10,8 +10,7 @@ Partial Public Module UserCode
     ''' </summary>
     Sub Click_fec5fec5(ByVal e As ControlEventArgs)
         Dim Partnumber As String
-        ' This local hides the built-in Today. It holds the current date at midnight.
-        Dim Today As Date = Date.Today  'today date
+        Dim CurrentDate As Date = Date.Today
         Dim DateTimePicker2 As Foxtable.WinForm.DateTimePicker 'date time picker End
         Dim Type As String 'type
         Dim DateTimePicker1 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1") 'date time picker begin
@@ -30,7 +29,7 @@ Partial Public Module UserCode
             e.Form.Controls("生成报表").Enabled = False
             MessageBox.Show("开始日期不能大于结束日期!", "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             e.Cancel = True
-        ElseIf DateTimePicker1.Value > Today OrElse DateTimePicker2.Value > Today Then
+        ElseIf DateTimePicker1.Value > CurrentDate OrElse DateTimePicker2.Value > CurrentDate Then
             e.Form.Controls("生成报表").Enabled = False
             MessageBox.Show("开始日期或结束日期不能大于当天日期!", "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             e.Cancel = True
